@@ -117,6 +117,9 @@ Public Class score_Num
         dsMe.Tables.Add(dtCompare)
 
         ex_score()
+        If db_connection.State = ConnectionState.Open Then
+            db_connection.Close()
+        End If
     End Sub
 
 
@@ -298,10 +301,10 @@ Public Class score_Num
         Next
         sw.Close()
         ' The error rate text is converted to a number here. Only tests 1 and 2 set a result.
-        If ExamArgs.TestNo = "1" Then
+        If p = 1 Then
             Err1 = err_percent
             Score1 = net_score
-        ElseIf ExamArgs.TestNo = "2" Then
+        ElseIf p = 2 Then
             Err2 = err_percent
             Score2 = net_score
         End If
@@ -461,10 +464,6 @@ Public Class score_Num
             MessageBox.Show("練習模式資料庫錯誤！" & ex.ToString)
         End Try
 
-        If db_connection.State = ConnectionState.Open Then
-            db_connection.Close()
-        End If
-
     End Sub
     ''' <summary>
     ''' Right-aligns str in a field of count characters and cuts longer strings to their first count
@@ -542,6 +541,7 @@ Public Class score_Num
     End Function
     Public Sub write_to_table(ByVal answer_data As String, ByVal p As Integer)
         Dim str As String = ""
+        dtCompare.Clear()
         ' Splitting on CR and then removing LF accepts both CRLF and bare CR line endings.
         Dim str_line() As String = answer_data.Trim.Split(vbCr)
         Dim idxEx As Integer = 0

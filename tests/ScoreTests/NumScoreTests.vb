@@ -24,4 +24,98 @@ Public Class NumScoreTests
         Assert.Equal(2, report.Split(New String() {"      F"}, StringSplitOptions.None).Length - 1)
         Assert.Equal({"S001|Amy|05|文章練習（單）|P001|NUM|18|6"}, run.Db("SELECT ID,StuName,ClassNum,Topic,Tno,Keyin,ErrPercen,Average FROM TempScore"))
     End Sub
+
+    ''' <summary>n right and k wrong entries of the paper's "1234" (5 strokes each): in one minute
+    ''' the score is 5 * n and the error rate k / (5 * (n + k)) in percent.</summary>
+    Private Shared Function Entries(ByVal n As Integer, ByVal k As Integer) As String
+        Return String.Concat(Enumerable.Repeat("1234" & vbLf, n)) & String.Concat(Enumerable.Repeat("1235" & vbLf, k))
+    End Function
+
+    Private Shared Function RunOf1234() As ExamRun
+        Return New ExamRun(GetType(NumScore.Crypt).Assembly, "G1|" & String.Join("|", Enumerable.Repeat("1234", 20)) & vbLf & ".pa" & vbLf & "G2|" & String.Join("|", Enumerable.Repeat("1234", 20)) & vbLf)
+    End Function
+
+    Private Shared Sub TwoTests(ByVal run As ExamRun, ByVal mode As String, ByVal first As String, ByVal second As String)
+        run.Typed("NTest-1", first)
+        run.Start(mode, "1", times:="60,60")
+        run.Typed("NTest-2", second)
+        run.Start(mode, "2", times:="60,60")
+    End Sub
+
+    <Theory>
+    <InlineData(10, 0, 8, 2, "50|0|40|4|50|0")>
+    <InlineData(6, 4, 5, 0, "30|8|25|0|25|0")>
+    <InlineData(8, 2, 8, 0, "40|4|40|0|40|0")>
+    Public Sub ExamModeKeepsTheScoreThatCompareScoreChooses(ByVal n1 As Integer, ByVal k1 As Integer, ByVal n2 As Integer, ByVal k2 As Integer, ByVal row As String)
+        Dim run As ExamRun = RunOf1234()
+        Dim ans As String = Path.Combine(run.Save, "ANS.mdb")
+        ExamRun.MakeDb(ans)
+        TwoTests(run, "5", Entries(n1, k1), Entries(n2, k2))
+        Assert.Equal({"01|E001|S001|P001|" & row}, ExamRun.Query(ans, "SELECT ExamPlaceNo,ExamNo,UserID,ExamPaperNo,Score1,Err1,Score2,Err2,Score,Err FROM KeyIn"))
+    End Sub
+
+    <Fact>
+    Public Sub ExamModeReplacesTest1AndInsertsALoneTest2()
+        Dim run As ExamRun = RunOf1234()
+        Dim ans As String = Path.Combine(run.Save, "ANS.mdb")
+        ExamRun.MakeDb(ans)
+        run.Typed("NTest-2", Entries(6, 0))
+        run.Start("5", "2", times:="60,60")
+        Assert.Equal({"||30|0|"}, ExamRun.Query(ans, "SELECT Score1,Err1,Score2,Err2,Score FROM KeyIn"))
+        run.Typed("NTest-1", Entries(7, 0))
+        run.Start("5", "1", times:="60,60")
+        run.Start("5", "1", times:="60,60")
+        Assert.Equal({"35|0|"}, ExamRun.Query(ans, "SELECT Score1,Err1,Score2 FROM KeyIn"))
+    End Sub
+
+    <Fact>
+    Public Sub SimulatedTestComparesTodaysRow()
+        Dim run As ExamRun = RunOf1234()
+        TwoTests(run, "3", Entries(10, 0), Entries(8, 2))
+        Assert.Equal({"S001|Amy|A05|P001|50|0|40|4|50|0|5|NUM|" & DateTime.Now.ToString("yyyy/MM/dd")},
+                     run.Db("SELECT ID,StuName,TestNum,Tno,Score1,Err1,Score2,Err2,Score,Err,SubtractScore,Keyin,substr(TestDay,1,10) FROM TestScore_Student"))
+    End Sub
+
+    <Fact>
+    Public Sub OfflineModeComparesWithTest1()
+        Dim run As ExamRun = RunOf1234()
+        run.Typed("NTest-1", Entries(5, 0))
+        run.Start("4", "1", times:="60,60")
+        TwoTests(run, "4", Entries(10, 0), Entries(8, 2))
+        Assert.Equal({"A05|P001|50|0|40|4|50|0"}, run.Db("SELECT * FROM OfflineScore"))
+    End Sub
+
+    <Fact>
+    Public Sub StudentIsInsertedOnceThenUpdated()
+        Dim run As ExamRun = RunOf1234()
+        run.Typed("NTest-2", Entries(8, 0))
+        run.Start("2", "2", times:="60,60")
+        run.Start("2", "2", times:="60,60")
+        run.Start("2", "2", "A234567890", "60,60")
+        Assert.Equal({"S001|Amy|05|True", "A234567890|Amy|05|True"}, run.Db("SELECT * FROM personal_student"))
+        Assert.Equal({"文章練習（雙）|P001-2|40|0", "文章練習（雙）|P001-2|40|0", "文章練習（雙）|P001-2|40|0"}, run.Db("SELECT Topic,Tno||'-2',Average,ErrPercen FROM TempScore"))
+    End Sub
+
+    <Fact>
+    Public Sub TestNo3ScoresBothTestsInOneRun()
+        Dim run As ExamRun = RunOf1234()
+        run.Typed("NTest-1", Entries(10, 0))
+        run.Typed("NTest-2", Entries(8, 2))
+        run.Start("2", "3", times:="60,60")
+        Assert.Contains("每分鐘淨擊鍵數（Ｇ）：       50", run.Report("NTest-1"))
+        Dim report2 As String = run.Report("NTest-2")
+        Assert.Contains("每分鐘淨擊鍵數（Ｇ）：       40", report2)
+        Assert.Contains("錯誤筆數 （Ｃ）：             2", report2)
+        Assert.Equal({"0|0", "40|4"}, run.Db("SELECT Average,ErrPercen FROM TempScore"))
+    End Sub
+
+    <Fact>
+    Public Sub TestNo3SkipsAMissingTypingFile()
+        Dim run As ExamRun = RunOf1234()
+        run.Typed("NTest-1", Entries(10, 0))
+        run.Start("1", "3", times:="60,60")
+        Assert.Contains("每分鐘淨擊鍵數（Ｇ）：       50", run.Report("NTest-1"))
+        Assert.False(File.Exists(Path.Combine(run.Save, "NTest-2.scr")))
+        Assert.Equal({"50|0"}, run.Db("SELECT Average,ErrPercen FROM TempScore"))
+    End Sub
 End Class
