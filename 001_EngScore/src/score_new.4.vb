@@ -70,7 +70,7 @@ Partial Public Class score_new
             Dim st_ As String = String.Empty
             ' The query is deferred, so each Count and each index runs it again over
             ' dtAnswerWords.
-            Dim get_right_word = (From r In dtAnswerWords Where r.Field(Of Integer)("ex_num") = b And r.Field(Of Integer)("line_number") = line_compare And r.Field(Of String)("words").StartsWith(st_word_exoist) Select r)
+            Dim get_right_word = (From r In dtAnswerWords Where r.Field(Of String)("ex_num") = b.ToString And r.Field(Of Integer)("line_number") = line_compare And r.Field(Of String)("words").StartsWith(st_word_exoist) Select r)
             If get_right_word.Count > 0 Then
                 ' Every candidate already starts with st_word_exoist, so the first one decides. It
                 ' wins if its number equals the student's last word number or is less than three

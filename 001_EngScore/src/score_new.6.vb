@@ -64,7 +64,7 @@ Partial Public Class score_new
                 Else
                     line_word = sr("line_words").ToString.Substring(0, 5)
                 End If
-                If check_is_blank(line_word) = False Then
+                If check_blank(line_word) = False Then
                 End If
             End If
             ' These deductions apply to every indented answer line, whether or not the student
@@ -84,7 +84,7 @@ Partial Public Class score_new
                 If awr(0)("words").ToString.Length - awr(0)("words").ToString.Trim.Length >= 2 Then
                     ar("line_errors") += 1
                 End If
-                If check_is_blank(awr(0)("words")) Then
+                If check_blank(awr(0)("words")) Then
                     ' This keeps one space as a strike. A word "   " loses 2.
                     ar("get_strikes") -= (awr(0)("words").ToString.Length - 1)
                 End If
@@ -118,7 +118,7 @@ Partial Public Class score_new
                 Else
                     line_word = sr("line_words").ToString.Substring(0, 5)
                 End If
-                If check_is_blank(line_word) = False Then
+                If check_blank(line_word) = False Then
                     If line_word.StartsWith(" ") Then
 
                     End If
@@ -202,7 +202,7 @@ Partial Public Class score_new
                             ' If the same text still occurs among the unmarked answer words of
                             ' this line, get_student_word1 is used instead of get_student_word.
                             If Not a_word = "  " And Not a_word = "     " Then
-                                a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString = "" And one("line_number") = ar("line_number") And one("stu_line_number") = sr("line_number") _
+                                a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString = "" And one("line_number") = ar("line_number") And one("stu_line_number").ToString = sr("line_number").ToString _
                                    And one("words") = a_word And one("ex_num") = p).ToArray
                                 If a_wordsnew.Count >= 1 Then
                                     sc = get_student_word1(stwr, a_word, line_f)
@@ -252,7 +252,7 @@ Partial Public Class score_new
                                 '-------check punctuation----------
                                 If Not upper_lower(a_word, zee) Then
                                     If (a_word <> " " And zee <> " ") Then
-                                        a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString = "" And one("line_number") = ar("line_number") And one("stu_line_number") = sr("line_number") And one("words") = zee And one("ex_num") = p).ToArray
+                                        a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString = "" And one("line_number") = ar("line_number") And one("stu_line_number").ToString = sr("line_number").ToString And one("words") = zee And one("ex_num") = p).ToArray
                                         If a_wordsnew.Count = 0 Then
                                             awr(i)("a_line") = "-"
                                             Console.WriteLine("行號：3465" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：-")
@@ -307,7 +307,7 @@ Partial Public Class score_new
 
                             If a_word = "  " Then
                                 If line_f < stwr.Length - 1 Then
-                                    a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString <> "" And one("line_number") = ar("line_number") And one("stu_line_number") = sr("line_number") And one("words") <> "" And one("ex_num") = p).ToArray
+                                    a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString <> "" And one("line_number") = ar("line_number") And one("stu_line_number").ToString = sr("line_number").ToString And one("words") <> "" And one("ex_num") = p).ToArray
                                     If a_wordsnew.Count = 0 Then
                                         awr(i)("a_line") = "-"
                                         Console.WriteLine("行號：3520" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：-")

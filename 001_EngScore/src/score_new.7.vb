@@ -247,7 +247,7 @@ Partial Public Class score_new
     ''' Only the first student row is checked, so sr must not be empty.
     ''' </summary>
     Public Function get_student_word3(ByVal sr() As DataRow, ByVal str As String, ByVal start As Integer) As Integer
-        If check_is_blank(sr(0).Item("words").ToString()) Then
+        If check_blank(sr(0).Item("words").ToString()) Then
             Return 0
         End If
         Return -1

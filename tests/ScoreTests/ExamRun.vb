@@ -42,8 +42,9 @@ Public Class ExamRun
         File.WriteAllText(Path.Combine(Save, name), text.Replace(vbLf, vbCrLf))
     End Sub
 
+    ''' <summary>The .scr report, its lines ended by vbLf with no trailing spaces.</summary>
     Public Function Report(ByVal name As String) As String
-        Return File.ReadAllText(Path.Combine(Save, name & ".scr"))
+        Return String.Join(vbLf, File.ReadAllLines(Path.Combine(Save, name & ".scr")).Select(Function(l) l.TrimEnd()))
     End Function
 
     ''' <summary>The rows of a query on a database file, each row its fields joined by "|".</summary>
