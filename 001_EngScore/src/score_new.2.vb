@@ -33,7 +33,7 @@ Partial Public Class score_new
                 ' Keeps only comparisons where at least half the words of the line are correct: 4
                 ' of 8 passes at 0.5, and 3 of 8 fails at 0.375. If none pass, corrects stays 0
                 ' and answer line x is left for the later passes.
-                Dim dr() As DataRow = dtCompare.Select("(CONVERT(word_corrects,'System.Double')/CONVERT(line_words,'System.Double'))>=0.5 and ans_line_number=" & x)
+                Dim dr() As DataRow = dtCompare.Select("(CONVERT(word_corrects,'System.Double')/CONVERT(line_words,'System.Double'))>=0.5 and ans_line_number=" & x & " and ex_num=" & p)
                 If dr.Length > 0 Then
                     Dim lst As New List(Of Integer)
                     For j As Integer = 0 To dr.Length - 1
@@ -537,13 +537,13 @@ Partial Public Class score_new
         If drr1.Length > 0 Then
             For x As Integer = 0 To drr1.Length - 1
 
-                Dim drr() As DataRow = dtCompare.Select("stu_line_number=" & drr1(x)("line_number") & " and ans_line_number <=" & rows_cnt)
+                Dim drr() As DataRow = dtCompare.Select("stu_line_number=" & drr1(x)("line_number") & " and ans_line_number <=" & rows_cnt & " and ex_num=" & p)
                 Dim maxcnt As Integer = drr.Max(Function(p1) p1("word_corrects"))
 
 
                 ' drr2(0) is the first row with that count, so ties are settled by the table's row
                 ' order.
-                Dim drr2() As DataRow = dtCompare.Select("stu_line_number=" & drr1(x)("line_number") & " and word_corrects=" & maxcnt)
+                Dim drr2() As DataRow = dtCompare.Select("stu_line_number=" & drr1(x)("line_number") & " and word_corrects=" & maxcnt & " and ex_num=" & p)
 
 
                 ' The student line is set whether or not the answer line is already taken.

@@ -137,15 +137,15 @@ Partial Public Class score_new
                 End If
                 ' line_word_errors is rebuilt from the marks still set on answer and student
                 ' words. This replaces the decrements made in the loop above.
-                Dim word_fixed() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & line_compare & " and stu_line_number=" & line_number)
-                Dim word_fixed_by_stu() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number)
+                Dim word_fixed() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & line_compare & " and stu_line_number=" & line_number & " and ex_num=" & b)
+                Dim word_fixed_by_stu() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & b)
 
                 correct_line_exist(0)("line_word_errors") = word_fixed_by_stu.Length() + word_fixed.Length
                 correct_line_exist(0)("line_errors") = 0
             Else
                 Dim last_line() As DataRow = dtStudent.Select("is_last_line=1")
 
-                Dim a_line() As DataRow = dtAnswerWords.Select("line_number=" & line_number)
+                Dim a_line() As DataRow = dtAnswerWords.Select("line_number=" & line_number & " and ex_num=" & b)
 
                 If a_line(a_line.Length - 1).ToString.Length < st_word_exoist.Length Then
                     last_line(0)("line_strikes") = last_line(0)("line_strikes") - st_word_exoist.Length + a_line(find_word_max_order - 1)("words").ToString.Length + 1
@@ -193,8 +193,8 @@ Partial Public Class score_new
 
                         End Try
                     Next
-                    Dim word_fixed() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & line_compare & " and stu_line_number=" & line_number)
-                    Dim word_fixed_by_stu() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number)
+                    Dim word_fixed() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & line_compare & " and stu_line_number=" & line_number & " and ex_num=" & b)
+                    Dim word_fixed_by_stu() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & b)
                     correct_line_exist(0)("line_word_errors") = word_fixed_by_stu.Length + word_fixed.Length
                     correct_line_exist(0)("line_errors") = 0
                 End If

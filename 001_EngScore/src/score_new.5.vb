@@ -260,11 +260,11 @@ Partial Public Class score_new
         If exam_score < 0 Then
             exam_score = 0
         End If
-        If ExamArgs.TestNo = "1" Then
+        If p = 1 Then
             ' Math.Ceiling rounds any fraction up, so 22.1 is stored as 23.
             Score1 = Math.Ceiling(exam_score).ToString
             Err1 = 0
-        ElseIf ExamArgs.TestNo = "2" Then
+        ElseIf p = 2 Then
             Score2 = Math.Ceiling(exam_score).ToString
             Err2 = 0
         End If
@@ -382,10 +382,10 @@ Partial Public Class score_new
 
                 ' Practice modes store the current attempt as is, with no comparison against the
                 ' other attempt.
-                If ExamArgs.TestNo = "1" Then
+                If p = 1 Then
                     Score3 = Score1
                     Err3 = Err1
-                ElseIf ExamArgs.TestNo = "2" Then
+                ElseIf p = 2 Then
                     Score3 = Score2
                     Err3 = Err2
                 End If
@@ -445,11 +445,6 @@ Partial Public Class score_new
             MessageBox.Show("離線評分資料庫錯誤！" & ex.ToString)
         End Try
 
-
-        ' db_connection is closed here for every mode, so later users must reopen it.
-        If db_connection.State = ConnectionState.Open Then
-            db_connection.Close()
-        End If
         sw.Close()
     End Sub
 
