@@ -51,7 +51,7 @@ Partial Public Class score_new
         Dim awr() As DataRow = dtAnswerWords.Select("a_line='-' and line_number=" & ans_line & " and stu_line_number=" & stu_line_number & " and ex_num=" & p)
         For Each aw As DataRow In awr
             For j As Integer = 0 To stwr.Length - 3
-                If stwr(j)("words") & stwr(j + 2)("words") = aw("words") And stwr(j + 1)("words") = " " And stwr(j)("b_line").ToString & stwr(j + 2)("b_line").ToString <> "**" Then
+                If stwr(j)("words") & stwr(j + 2)("words") = aw("words") And stwr(j + 1)("words") = " " Then
                     aw("a_line") = ""
                     aw("word_compare") = stwr(j)("words_number")
                     stwr(j)("word_compare") = aw("words_number")

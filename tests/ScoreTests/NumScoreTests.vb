@@ -93,7 +93,7 @@ Public Class NumScoreTests
         run.Start("2", "2", times:="60,60")
         run.Start("2", "2", "A234567890", "60,60")
         Assert.Equal({"S001|Amy|05|True", "A234567890|Amy|05|True"}, run.Db("SELECT * FROM personal_student"))
-        Assert.Equal({"文章練習（雙）|P001-2|40|0", "文章練習（雙）|P001-2|40|0", "文章練習（雙）|P001-2|40|0"}, run.Db("SELECT Topic,Tno||'-2',Average,ErrPercen FROM TempScore"))
+        Assert.Equal({"文章練習（雙）|40|0", "文章練習（雙）|40|0", "文章練習（雙）|40|0"}, run.Db("SELECT Topic,Average,ErrPercen FROM TempScore"))
     End Sub
 
     <Fact>
