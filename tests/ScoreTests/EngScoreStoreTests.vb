@@ -11,6 +11,7 @@ Public Class EngScoreStoreTests
     ' 60 strokes each, 12.
     Shared ReadOnly Tie1 As String = EngScoreTests.Typing("     The morning sun rose slowly over the quiet village, and")
     Shared ReadOnly Tie2 As String = EngScoreTests.Typing("     A letter arrived at the office on Monday morning from a")
+    Shared ReadOnly Typings As New Dictionary(Of String, String) From {{"long1", Long1}, {"short1", Short1}, {"long2", Long2}, {"short2", Short2}, {"tie1", Tie1}, {"tie2", Tie2}}
 
     Private Shared Function TwoTests(ByVal mode As String, ByVal first As String, ByVal second As String) As ExamRun
         Dim run As ExamRun = EngScoreTests.NewRun()
@@ -27,8 +28,7 @@ Public Class EngScoreStoreTests
     <InlineData("short1", "long2", "16|0|44|0|44|0")>
     <InlineData("tie1", "tie2", "12|0|12|0|12|0")>
     Public Sub ExamModeKeepsTheHigherScore(ByVal first As String, ByVal second As String, ByVal row As String)
-        Dim typings As New Dictionary(Of String, String) From {{"long1", Long1}, {"short1", Short1}, {"long2", Long2}, {"short2", Short2}, {"tie1", Tie1}, {"tie2", Tie2}}
-        Dim run As ExamRun = TwoTests("5", typings(first), typings(second))
+        Dim run As ExamRun = TwoTests("5", Typings(first), Typings(second))
         Assert.Equal({"01|E001|S001|P001|" & row}, ExamRun.Query(Path.Combine(run.Save, "ANS.mdb"), "SELECT ExamPlaceNo,ExamNo,UserID,ExamPaperNo,Score1,Err1,Score2,Err2,Score,Err FROM KeyIn"))
     End Sub
 
@@ -49,8 +49,7 @@ Public Class EngScoreStoreTests
     <InlineData("long1", "short2", "99|0|15|0|99|0")>
     <InlineData("short1", "long2", "16|0|44|0|44|0")>
     Public Sub SimulatedTestComparesTodaysRow(ByVal first As String, ByVal second As String, ByVal row As String)
-        Dim typings As New Dictionary(Of String, String) From {{"long1", Long1}, {"short1", Short1}, {"long2", Long2}, {"short2", Short2}}
-        Dim run As ExamRun = TwoTests("3", typings(first), typings(second))
+        Dim run As ExamRun = TwoTests("3", Typings(first), Typings(second))
         Assert.Equal({"S001|Amy|A05|P001|" & row & "|5|ENG|" & DateTime.Now.ToString("yyyy/MM/dd")},
                      run.Db("SELECT ID,StuName,TestNum,Tno,Score1,Err1,Score2,Err2,Score,Err,SubtractScore,Keyin,substr(TestDay,1,10) FROM TestScore_Student"))
     End Sub
