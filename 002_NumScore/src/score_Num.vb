@@ -238,12 +238,12 @@ Public Class score_Num
         Dim net_score As Integer = CInt(Math.Ceiling(Convert.ToDouble(net_strikes) / Convert.ToDouble(ex_time) * 60))
 
         ' Divides by whole minutes only, so leftover seconds are dropped: 600 strikes in 150 s
-        ' gives 600 / 2 = 300, not 240.
-        Dim strikes_per_minute As Integer = CInt(Math.Ceiling(CInt(total_strikes) / CDbl(str_time)))
+        ' gives 600 / 2 = 300, not 240. A test under one minute divides by its exact seconds.
+        Dim strikes_per_minute As Integer = CInt(Math.Ceiling(CInt(total_strikes) / If(CDbl(str_time) = 0, ex_time / 60, CDbl(str_time))))
 
         ' The rate is errors against strikes per minute, not against total strikes, and is rounded
-        ' to a whole number. For example, 4 / 300 * 100 = 1.33 gives "1".
-        Dim err_percent As String = Decimal.Parse(total_errors / strikes_per_minute * 100).ToString("0")
+        ' to a whole number. For example, 4 / 300 * 100 = 1.33 gives "1". No strikes give "0".
+        Dim err_percent As String = Decimal.Parse(If(strikes_per_minute = 0, 0, total_errors / strikes_per_minute * 100)).ToString("0")
 
         ' Overwrites any earlier report with the same name.
         Dim sw As New StreamWriter(ExamArgs.SaveExamFilePath & student_file_name & ".scr", False)
@@ -518,6 +518,7 @@ Public Class score_Num
         Dim sr As System.IO.StreamReader
         sr = New IO.StreamReader(student_file)
         rReturn = sr.ReadToEnd
+        sr.Close()
         Return rReturn
     End Function
     Public Function get_answer(ByVal answer_file As String, ByVal iType As Integer) As String
@@ -525,6 +526,7 @@ Public Class score_Num
         Dim sr As System.IO.StreamReader
         sr = New IO.StreamReader(answer_file)
         Dim str11 As String = sr.ReadToEnd
+        sr.Close()
         Dim c As New Crypt
         str11 = c.Decrypt(str11)
         Dim spliter(0) As String

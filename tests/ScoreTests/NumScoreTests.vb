@@ -42,6 +42,18 @@ Public Class NumScoreTests
         run.Start(mode, "2", times:="60,60")
     End Sub
 
+    ''' <summary>A test under one minute, and an empty typing file.</summary>
+    <Theory>
+    <InlineData(5, "30,30", "       50", "50|0")>
+    <InlineData(0, "60,60", "        0", "0|0")>
+    Public Sub ScoresAShortOrEmptyTest(ByVal n As Integer, ByVal times As String, ByVal perMinute As String, ByVal row As String)
+        Dim run As ExamRun = RunOf1234()
+        run.Typed("NTest-1", Entries(n, 0))
+        run.Start("1", "1", times:=times)
+        Assert.Contains("每分鐘總擊鍵數（Ｅ）：" & perMinute, run.Report("NTest-1"))
+        Assert.Equal({row}, run.Db("SELECT Average,ErrPercen FROM TempScore"))
+    End Sub
+
     <Theory>
     <InlineData(10, 0, 8, 2, "50|0|40|4|50|0")>
     <InlineData(6, 4, 5, 0, "30|8|25|0|25|0")>
