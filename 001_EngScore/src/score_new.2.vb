@@ -193,7 +193,7 @@ Partial Public Class score_new
                                     ' it yet.
                                     Dim drr2() As DataRow = dtAnswer.Select("line_number=" & x)
                                     If drr2(0).Item("line_compare").ToString = "0" Then
-                                        drr2(0)("line_compare") = (x)
+                                        drr2(0)("line_compare") = (dvs(pp).Item("stu_line_number").ToString)
                                         Dim drwr() As DataRow = dtAnswerWords.Select("line_number=" & x & " and ex_num=" & p)
                                         For i As Integer = 0 To drwr.Length - 1
                                             drwr(i).Item("stu_line_number") = (dvs(pp).Item("stu_line_number").ToString)
@@ -276,6 +276,11 @@ Partial Public Class score_new
                                 If check_blank(drr3(0)("line_words")) = True Then
                                     Continue For
                                 End If
+                                ' A student line more than 5 lines above the answer line is left
+                                ' unpaired here, for the final pass.
+                                If drr2(0).Item("line_number") - drr3(0).Item("line_number") > 5 Then
+                                    Exit For
+                                End If
 
                                 drr3(0)("is_use") = 1
                                 drr3(0)("line_compare") = drr2(0).Item("line_number").ToString
@@ -284,11 +289,6 @@ Partial Public Class score_new
                                 For i As Integer = 0 To drwr.Length - 1
                                     drwr(i).Item("stu_line_number") = (drr3(0).Item("line_number").ToString)
                                 Next
-                                ' Exiting here leaves the answer row's line_compare at 0, although
-                                ' the student row and the word rows already point at each other.
-                                If drr2(0).Item("line_number") - drr3(0).Item("line_number") > 5 Then
-                                    Exit For
-                                End If
                                 drr2(0).Item("line_compare") = (drr3(0).Item("line_number").ToString)
                             Else
 
@@ -413,10 +413,9 @@ Partial Public Class score_new
                                                     Dim dsr() As DataRow = dtStudent.Select(sqlstr)
                                                     If dsr.Length > 0 Then
                                                         If drr2(0).Item("line_number") - dsr(0)("line_number") > 5 Then
-                                                            ' Exit Sub leaves the whole method, so the remaining
-                                                            ' unmatched lines and the final pass below are
-                                                            ' skipped.
-                                                            Exit Sub
+                                                            ' Only the search of lower counts ends; the remaining
+                                                            ' unmatched lines and the final pass below still run.
+                                                            Exit For
                                                         Else
                                                             dsr(0)("line_compare") = nextline
                                                             dsr(0)("is_use") = 1

@@ -145,12 +145,12 @@ Partial Public Class score_new
                 drows(0)("get_strikes") += b_row(0)("words").ToString.Length
                 b_row(0)("b_line") = ""
                 ' Clears marks from the start position to the end of the answer line. Each
-                ' non-space word lowers line_word_errors, never below 0. Double-space entries lose
+                ' non-blank word lowers line_word_errors, never below 0. Double-space entries lose
                 ' their mark without changing the count. A position with no row throws and the
                 ' Catch skips it.
                 For ii As Integer = start_line_tmp To end_column_answer
                     Try
-                        If dtAnswerWords.Select("line_number=" & start_line & " and ex_num=" & p & " and words_number=" & ii)(0)("words") <> " " Then
+                        If dtAnswerWords.Select("line_number=" & start_line & " and ex_num=" & p & " and words_number=" & ii)(0)("words").ToString.Trim <> "" Then
                             If d(0)("line_word_errors") >= 1 Then
                                 drows = d
                                 drows(0)("line_word_errors") -= 1
@@ -172,7 +172,7 @@ Partial Public Class score_new
                     a_words = dtAnswerWords.Select("line_number =" & start_line & " and ex_num=" & p & " and words_number=" & word_compare + 2)(0)("words")
                     If a_words.StartsWith(words) Then
                         dtAnswerWords.Select("line_number=" & start_line & " and ex_num=" & p & " and words_number=" & word_compare + 2)(0)("a_line") = ""
-                        dtStudentWords.Select("line_number=" & start_line & " and ex_num=" & p & " and words_number=" & start_line_tmp)(0)("b_line") = ""
+                        b_row(0)("b_line") = ""
                         drows = d
                         drows(0)("line_word_errors") -= 1
                     End If
@@ -186,7 +186,7 @@ Partial Public Class score_new
                     End If
                     For ii As Integer = start_line_tmp To end_column_answer
                         Try
-                            If dtAnswerWords.Select("line_number=" & start_line & " and ex_num=" & p & " and words_number=" & ii)(0)("words") <> " " Then
+                            If dtAnswerWords.Select("line_number=" & start_line & " and ex_num=" & p & " and words_number=" & ii)(0)("words").ToString.Trim <> "" Then
                                 If d(0)("line_word_errors") >= 1 Then
                                     drows = d
                                     drows(0)("line_word_errors") -= 1

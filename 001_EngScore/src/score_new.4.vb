@@ -17,6 +17,10 @@ Partial Public Class score_new
         sql = ""
         find_b_line = False
         '' find last word number
+        ' A line of blank words has no last word to check.
+        If dtStudentWords.Compute("Max(words_number)", "line_number=" & line_number & " and ex_num=" & b & " and words <>' '") Is DBNull.Value Then
+            Return find_b_line
+        End If
         find_word_max_order = dtStudentWords.Compute("Max(words_number)", "line_number=" & line_number & " and ex_num=" & b & " and words <>' '")
 
         ' Throws IndexOutOfRangeException when the exercise has no student row with this line
@@ -60,9 +64,7 @@ Partial Public Class score_new
         sql = "line_number =" & line_compare & " and ex_num=" & b & " and words_number>=" & word_compare & " and words<>' '"
         Dim find_word_exist() As DataRow = dtAnswerWords.Select(sql)
         If find_word_exist.Length > 0 Then
-            ' find_word_max_order must be the number of a non-blank student word. If the line
-            ' holds only blanks, the Compute above returns DBNull and the Integer assignment
-            ' fails.
+            ' find_word_max_order is the number of the student's last non-blank word.
             Dim last_word() As DataRow = dtStudentWords.Select("line_number=" & line_number & " and ex_num=" & b & " and words_number=" & find_word_max_order)
             Dim st_word_exoist As String = last_word(0)("words")
 
@@ -145,10 +147,10 @@ Partial Public Class score_new
             Else
                 Dim last_line() As DataRow = dtStudent.Select("is_last_line=1")
 
-                Dim a_line() As DataRow = dtAnswerWords.Select("line_number=" & line_number & " and ex_num=" & b)
+                Dim a_line() As DataRow = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b)
 
-                If a_line(a_line.Length - 1).ToString.Length < st_word_exoist.Length Then
-                    last_line(0)("line_strikes") = last_line(0)("line_strikes") - st_word_exoist.Length + a_line(find_word_max_order - 1)("words").ToString.Length + 1
+                If a_line(a_line.Length - 1)("words").ToString.Length < st_word_exoist.Length Then
+                    last_line(0)("line_strikes") = last_line(0)("line_strikes") - st_word_exoist.Length + a_line(a_line.Length - 1)("words").ToString.Length + 1
                 End If
 
                 ' This branch applies only when exactly two answer words follow the last matched
@@ -161,7 +163,7 @@ Partial Public Class score_new
                             tp(0)("a_line") = ""
                         End If
 
-                        Dim tp_body() As DataRow = dtStudentWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & start_num)
+                        Dim tp_body() As DataRow = dtStudentWords.Select("line_number=" & line_number & " and ex_num=" & b & " and words_number=" & find_word_max_order)
                         If tp_body.Length > 0 Then
                             tp_body(0)("b_line") = ""
                             correct_line_exist(0)("line_word_errors") = correct_line_exist(0)("line_word_errors") - 1

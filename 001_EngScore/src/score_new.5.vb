@@ -227,7 +227,7 @@ Partial Public Class score_new
                             If dvWords.Item(iword).Item("b_line").ToString = "" Then
                                 aline &= StrDup(dvWords.Item(iword).Item("words").ToString.Length, " ")
                             Else
-                                aline &= dvWords.Item(iword).Item("b_line").ToString & StrDup(dvWords.Item(iword).Item("words").ToString.Length - 1, " ")
+                                aline &= dvWords.Item(iword).Item("b_line").ToString & StrDup(Math.Max(dvWords.Item(iword).Item("words").ToString.Length - 1, 0), " ")
                             End If
                         Next
 
@@ -390,9 +390,8 @@ Partial Public Class score_new
                     Err3 = Err2
                 End If
 
-                ' CInt rounds half to even, so 90 seconds gives 2 minutes and the 30 left over.
-                ' ex_time above uses \ instead and truncates.
-                oleCmd1.CommandText = "Insert into TempScore(ID,StuName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average,TestDate) Values (?,?,?,?,?,'ENG','" & CInt(ExamArgs.UseExamTime / 60) & "分" & ExamArgs.UseExamTime Mod 60 & "秒'," & countAllStroke & "," & ierr_score1 & "," & all_error & "," & Err3 & "," & Score3 & ",'" & DateTime.Now.ToString() & "')"
+                ' Int truncates to whole minutes, so 90 seconds gives 1 minute and the 30 left over.
+                oleCmd1.CommandText = "Insert into TempScore(ID,StuName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average,TestDate) Values (?,?,?,?,?,'ENG','" & Int(ExamArgs.UseExamTime / 60) & "分" & ExamArgs.UseExamTime Mod 60 & "秒'," & countAllStroke & "," & ierr_score1 & "," & all_error & "," & Err3 & "," & Score3 & ",'" & DateTime.Now.ToString() & "')"
                 SetCommandParameters(oleCmd1, ExamArgs.UserID, ExamArgs.UserName, ExamArgs.SeatNo, modestr, ExamArgs.ExamPaperNo & "-" & ExamArgs.TestNo)
                 oleCmd1.ExecuteNonQuery()
             End If

@@ -135,7 +135,7 @@ Partial Public Class score_new
                 swr = dtStudentWords.Select("ex_num=" & sr("ex_num") & " and line_number=" & sr("line_number"))
                 ar_word = ""
                 For i = 0 To swr.Length - 1
-                    If swr(i)("words").ToString.Trim <> " " Then
+                    If swr(i)("words").ToString.Trim <> "" Then
                         ar_word = swr(i)("words").ToString
                         Exit For
                     End If
@@ -221,10 +221,10 @@ Partial Public Class score_new
                                     If check_blank(stwr(sc)("words")) AndAlso Not a_word.Length = stwr(sc)("words").ToString.Length Then
                                         awr(i)("b_line") = "*"
                                         awr(i)("word_compare") = 102
-                                        awr(i)("stu_words_number") = stwr(line_f)("words_number")
-                                        stwr(line_f)("b_line") = "*"
-                                        stwr(line_f)("word_compare") = 102
-                                        awr(i)("word_compare_s") = stwr(line_f)("words_number")
+                                        awr(i)("stu_words_number") = stwr(sc)("words_number")
+                                        stwr(sc)("b_line") = "*"
+                                        stwr(sc)("word_compare") = 102
+                                        awr(i)("word_compare_s") = stwr(sc)("words_number")
                                         ' The cursor stays put for the next answer word.
                                         Continue For
                                     End If
@@ -318,11 +318,11 @@ Partial Public Class score_new
                                     End If
                                 End If
                             Else
-                                If i <= stwr.Length - 1 Then
-                                    ' This compares by index i, not by the cursor, and uses
+                                If line_f <= stwr.Length - 1 Then
+                                    ' This compares with the word at the cursor and uses
                                     ' containment. "cats" against "cat" gives 0, so it is not
                                     ' marked. An empty student word never marks it either.
-                                    If awr(i)("words").ToString.IndexOf(stwr(i)("words").ToString) = -1 Then
+                                    If awr(i)("words").ToString.IndexOf(stwr(line_f)("words").ToString) = -1 Then
                                         awr(i)("a_line") = "-"
                                         Console.WriteLine("行號：3539" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：-")
                                     End If
@@ -351,8 +351,8 @@ Partial Public Class score_new
                                 ' A match adds the answer word's length to the strikes, so "hello"
                                 ' adds 5.
                                 ar("get_strikes") += a_word.Length
-                                If line_f <= awr.Length - 1 Then
-                                    sc = check_duplicate(ar, line_f, line_f, awr, stwr)
+                                If i <= awr.Length - 1 Then
+                                    sc = check_duplicate(ar, i, line_f, awr, stwr)
                                 End If
                             End If
                         End If
@@ -376,7 +376,7 @@ Partial Public Class score_new
         ' the marks are final before counting.
         ar("line_word_errors") = ar_wordsnew.Length + a_wordsnew.Length
         If ar("is_last_line").ToString = "1" Then
-            result = "ex_num=" & p & " and line_number=" & sr("line_compare") & " and words=' '"
+            result = "ex_num=" & p & " and line_number=" & sr("line_number") & " and words=' '"
             ' This adds one strike for every single-space word but the first. Four blanks add 3,
             ' and no blanks subtract 1.
             ar("get_strikes") += dtStudentWords.Select(result).Count - 1

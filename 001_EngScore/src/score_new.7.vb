@@ -269,7 +269,7 @@ Partial Public Class score_new
                 Return -1
             End If
             If x < 0 Then
-                Return -1
+                Continue For
             End If
             '檢查 word_compare=0 的空白行
             If str <> " " Then
@@ -554,6 +554,7 @@ Partial Public Class score_new
         Dim str As String = ""
         Dim answer_data As StreamReader = New StreamReader(answer_file)
         Dim answer_string As String = answer_data.ReadToEnd()
+        answer_data.Close()
         Dim cc As Crypt = New Crypt
         answer_string = cc.Decrypt(answer_string)
         Dim sep() As String = {".pa" & vbCrLf}
@@ -576,6 +577,7 @@ Partial Public Class score_new
         Dim str As String = ""
         Dim student_data As StreamReader = New StreamReader(student_file)
         str = student_data.ReadToEnd()
+        student_data.Close()
         Return str
     End Function
     ''' <summary>

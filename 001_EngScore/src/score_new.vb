@@ -428,8 +428,8 @@ Partial Public Class score_new
     End Sub
 
     ''' <summary>
-    ''' Keeps the higher score and its error count. On a tie, the error count comes from the test
-    ''' named by TestNo, and Err3 keeps its previous value if TestNo is neither "1" nor "2".
+    ''' Keeps the higher score and its error count. On a tie, the error count comes from test 1 when
+    ''' TestNo is "1", and from test 2 otherwise.
     ''' </summary>
     Sub CompareScore()
         If Score1 > Score2 Then
@@ -444,7 +444,7 @@ Partial Public Class score_new
             Score3 = Score2
             If ExamArgs.TestNo = "1" Then
                 Err3 = Err1
-            ElseIf ExamArgs.TestNo = "2" Then
+            Else
                 Err3 = Err2
             End If
             level = GetLevel(Score3)
@@ -478,8 +478,8 @@ Partial Public Class score_new
                     If nr(0)("line_compare") = i Then
                         dr(0)("is_reverse") = 1
                         ' Changing i inside the For takes effect. With Next adding one more,
-                        ' checking resumes three lines after the marked one.
-                        i = i + 2
+                        ' checking resumes at the line after the pair.
+                        i = i + 1
                         If i = max Then
                             Exit Sub
                         End If

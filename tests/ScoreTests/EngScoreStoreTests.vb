@@ -76,13 +76,15 @@ Public Class EngScoreStoreTests
         Assert.Equal({"A05|P001|16|0|44|0|44|0"}, run.Db("SELECT * FROM OfflineScore"))
     End Sub
 
-    <Fact>
-    Public Sub PracticeStoresTheTestScored()
+    <Theory>
+    <InlineData("60,60", "1分0秒", 28)>
+    <InlineData("90,90", "1分30秒", 19)>
+    Public Sub PracticeStoresTheTestScored(ByVal times As String, ByVal useTime As String, ByVal score As Integer)
         Dim run As ExamRun = EngScoreTests.NewRun()
         run.Typed("ETest-2", EngScoreTests.Typing(9, "who wanted to know about the new products that we had shown at", "the spring"))
-        run.Start("2", "2", times:="60,60")
-        ' 65 + 68 + 10 strokes, 1 missing word: (143 - 5) / 5 = 27.6
-        Assert.Equal({"S001|Amy|05|文章練習（雙）|P001-2|ENG|1分0秒|143|138|1|0|28"},
+        run.Start("2", "2", times:=times)
+        ' 65 + 68 + 10 strokes, 1 missing word: (143 - 5) / 5 = 27.6 a minute
+        Assert.Equal({"S001|Amy|05|文章練習（雙）|P001-2|ENG|" & useTime & "|143|138|1|0|" & score},
                      run.Db("SELECT ID,StuName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average FROM TempScore"))
     End Sub
 

@@ -64,6 +64,12 @@ Public Class EngScoreTests
         Assert.Contains("Allerror:" & errors & "    Allstroke:", report)
     End Sub
 
+    <Fact>
+    Public Sub CountsAnOverlongWrongLastWordAsTheLinesLastWord()
+        ' "arrivedxyz" (10) is longer than "customer" (8): 24 - 10 + 8 + 1 = 23 strokes, less the indent.
+        Assert.Contains("Linestroke:18    Allstroke:494", Score(Typing(1, 2, 3, 4, 5, 6, 7, "     A letter arrivedxyz")))
+    End Sub
+
     <Theory>
     <InlineData("1,2,4,5,6,7", 12, "Lineerror:12   Allerror:12  - Loss Line")>
     <InlineData("1,2,3,          ,4,5,6,7", 1, "Lineerror:1   Allerror:1")>
