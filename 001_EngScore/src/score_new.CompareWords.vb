@@ -249,7 +249,7 @@ Partial Public Class score_new
                 sql = "line_number=" & find_line_in_student(0)("line_number").ToString & " and ex_num=" & p
                 Dim student_words() As DataRow = dtStudentWords.Select(sql)
 
-                chkeck_line_word_error(find_line_in_student(0), select_a_dv(i).Row, answer_words, p)
+                check_line_word_error(find_line_in_student(0), select_a_dv(i).Row, answer_words, p)
                 check_line_error(find_line_in_student(0), select_a_dv(i).Row)
             End If
         Next
@@ -265,7 +265,7 @@ Partial Public Class score_new
             If find_line_in_student.Length > 0 Then
                 Dim answer_words() As DataRow = dtAnswerWords.Select("stu_line_number=" & find_line_in_student(0)("line_number") & " and line_number=" & select_b_dv(i)("line_number").ToString & " and ex_num=" & p)
 
-                chkeck_line_word_error(find_line_in_student(0), select_b_dv(i).Row, answer_words, p)
+                check_line_word_error(find_line_in_student(0), select_b_dv(i).Row, answer_words, p)
                 check_line_error(find_line_in_student(0), select_a_dv(i).Row)
             End If
         Next

@@ -156,7 +156,7 @@ Partial Public Class score_new
     ''' line_f is the cursor into the student words. A '-' in a_line marks an answer word as
     ''' missing, and a '*' in b_line marks a student word as wrong or extra.
     ''' </summary>
-    Public Sub chkeck_line_word_error(ByVal sr As DataRow, ByVal ar As DataRow, ByVal a_words() As DataRow, ByVal p As Integer)
+    Public Sub check_line_word_error(ByVal sr As DataRow, ByVal ar As DataRow, ByVal a_words() As DataRow, ByVal p As Integer)
         Dim i As Integer
         Dim a_word As String
         Dim a_wordsnew As DataRow()

@@ -105,7 +105,7 @@ Partial Public Class score_new
 
     ''' <summary>
     ''' Adds the single-space words of each paired line but the last to its get_strikes;
-    ''' chkeck_line_word_error adds those of the last line.
+    ''' check_line_word_error adds those of the last line.
     ''' </summary>
     Sub add_blank_strikes(ByVal p As Integer)
         Dim dr() As DataRow = dtAnswer.Select("line_compare>0 and is_last_line=0 and ex_num=" & p)

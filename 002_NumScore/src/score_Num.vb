@@ -132,7 +132,7 @@ Public Class score_Num
             Dim student_file_name As String = ExamArgs.SaveExamFilePath & "NTest-" & ExamArgs.TestNo
             If IO.File.Exists(student_file_name) Then
                 write_to_table(answer_data, ExamArgs.TestNo)
-                compoare_word()
+                compare_word()
                 write_log("NTest-" & ExamArgs.TestNo, ExamArgs.TestNo)
             End If
         Else
@@ -142,7 +142,7 @@ Public Class score_Num
                 If IO.File.Exists(student_file_name) Then
                     Dim student_data As String = get_Student(student_file_name)
                     write_to_table(answer_data, xx)
-                    compoare_word()
+                    compare_word()
                     write_log("NTest-" & CType(xx, String), xx)
                 End If
             Next
@@ -478,7 +478,7 @@ Public Class score_Num
         End If
         Return new_str
     End Function
-    Public Sub compoare_word()
+    Public Sub compare_word()
 
         ' Stops at the first row without a student entry, matching the sequential fill in
         ' write_to_table.
