@@ -66,21 +66,21 @@ Partial Public Class score_new
         If find_word_exist.Length > 0 Then
             ' find_word_max_order is the number of the student's last non-blank word.
             Dim last_word() As DataRow = dtStudentWords.Select("line_number=" & line_number & " and ex_num=" & b & " and words_number=" & find_word_max_order)
-            Dim st_word_exoist As String = last_word(0)("words")
+            Dim st_last_word As String = last_word(0)("words")
 
             Dim start_num As Integer = 0
             Dim st_ As String = String.Empty
             ' The query is deferred, so each Count and each index runs it again over
             ' dtAnswerWords.
-            Dim get_right_word = (From r In dtAnswerWords Where r.Field(Of String)("ex_num") = b.ToString And r.Field(Of Integer)("line_number") = line_compare And r.Field(Of String)("words").StartsWith(st_word_exoist) Select r)
+            Dim get_right_word = (From r In dtAnswerWords Where r.Field(Of String)("ex_num") = b.ToString And r.Field(Of Integer)("line_number") = line_compare And r.Field(Of String)("words").StartsWith(st_last_word) Select r)
             If get_right_word.Count > 0 Then
-                ' Every candidate already starts with st_word_exoist, so the first one decides. It
+                ' Every candidate already starts with st_last_word, so the first one decides. It
                 ' wins if its number equals the student's last word number or is less than three
                 ' past it. Otherwise the last candidate is used. Example: last student word is
                 ' number 5. A candidate at 7 is taken (7-5=2), and so is one at 3. If the first
                 ' candidate is at 9, the last candidate is taken instead.
                 For i As Integer = 0 To get_right_word.Count - 1
-                    If get_right_word(i)("words").ToString.StartsWith(st_word_exoist) Then
+                    If get_right_word(i)("words").ToString.StartsWith(st_last_word) Then
                         If get_right_word(i)("words_number") = find_word_max_order Then
                             st_ = get_right_word(i)("words")
                             Exit For
@@ -104,7 +104,7 @@ Partial Public Class score_new
 
             End If
             Dim max_num As Integer = Convert.ToInt32(dtAnswerWords.Compute("Max(words_number)", "line_number =" & line_compare & " and ex_num=" & b))
-            If st_.StartsWith(st_word_exoist) Then
+            If st_.StartsWith(st_last_word) Then
                 For i As Integer = start_num To max_num Step 1
                     ' Any failure, including a gap in words_number where Select finds no row, is
                     ' swallowed and that number is skipped.
@@ -132,7 +132,7 @@ Partial Public Class score_new
                 ' Adds the full length of the student's last word, including any padding.
                 correct_line_exist(0)("get_strikes") = correct_line_exist(0)("get_strikes") + last_word(0)("words").ToString.Length
                 ' An empty b_line means the last word was accepted. "*" leaves it marked as wrong.
-                If st_.IndexOf(st_word_exoist.Trim) <> -1 Then
+                If st_.IndexOf(st_last_word.Trim) <> -1 Then
                     last_word(0)("b_line") = ""
                 Else
                     last_word(0)("b_line") = "*"
@@ -149,15 +149,15 @@ Partial Public Class score_new
 
                 Dim a_line() As DataRow = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b)
 
-                If a_line(a_line.Length - 1)("words").ToString.Length < st_word_exoist.Length Then
-                    last_line(0)("line_strikes") = last_line(0)("line_strikes") - st_word_exoist.Length + a_line(a_line.Length - 1)("words").ToString.Length + 1
+                If a_line(a_line.Length - 1)("words").ToString.Length < st_last_word.Length Then
+                    last_line(0)("line_strikes") = last_line(0)("line_strikes") - st_last_word.Length + a_line(a_line.Length - 1)("words").ToString.Length + 1
                 End If
 
                 ' This branch applies only when exactly two answer words follow the last matched
                 ' one.
                 If word_compare + 2 = max_num Then
                     st_ = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & b & " and words_number=" & word_compare + 2)(0)("words")
-                    If st_.StartsWith(st_word_exoist) Then
+                    If st_.StartsWith(st_last_word) Then
                         Dim tp() As DataRow = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & word_compare + 2)
                         If tp.Length <> 0 Then
                             tp(0)("a_line") = ""
@@ -175,7 +175,7 @@ Partial Public Class score_new
                     If word_compare > 1 Then
                         ' If the answer word just before the last match equals the student's last
                         ' word, start one earlier so it is cleared too.
-                        If dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & b & " and words_number=" & word_compare - 1)(0)("words") = st_word_exoist Then
+                        If dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & b & " and words_number=" & word_compare - 1)(0)("words") = st_last_word Then
                             start_num = start_num - 1
                         End If
                     End If

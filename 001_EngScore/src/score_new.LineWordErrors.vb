@@ -169,7 +169,7 @@ Partial Public Class score_new
         Dim line_f As Integer
 
 
-        Dim zee As String = ""
+        Dim s_word As String = ""
         stwr = dtStudentWords.Select("line_number=" & sr("line_number").ToString & " and ex_num=" & p)
         If a_words Is Nothing Then
             awr = dtAnswerWords.Select("line_number=" & ar("line_number").ToString & " and stu_line_number=" & sr("line_number") & " and ex_num=" & p)
@@ -183,11 +183,11 @@ Partial Public Class score_new
         Else
             For i = 0 To awr.Length - 1
                 a_word = awr(i)("words").ToString
-                zee = ""
-                ' Once the student words run out, zee stays "" and each remaining answer word is
+                s_word = ""
+                ' Once the student words run out, s_word stays "" and each remaining answer word is
                 ' compared with an empty word.
                 If line_f <= stwr.Length - 1 Then
-                    zee = stwr(line_f)("words").ToString
+                    s_word = stwr(line_f)("words").ToString
                 End If
                 If a_word <> " " Then
                     If ar("line_compare").ToString = "-1" And Not check_blank(a_word) Then
@@ -196,7 +196,7 @@ Partial Public Class score_new
                         End If
                         stwr(line_f)("word_compare") = 102
                     Else
-                        If (a_word <> zee) Then
+                        If (a_word <> s_word) Then
                             sc = 0   '-----search continue word
 
                             ' If the same text still occurs among the unmarked answer words of
@@ -236,26 +236,26 @@ Partial Public Class score_new
                             If sc <> -1 Then
                                 If sc < stwr.Length Then
                                     line_f = sc
-                                    zee = stwr(sc)("words").ToString
+                                    s_word = stwr(sc)("words").ToString
                                 Else
                                     ' When the index is past the end, the cursor stays where it
                                     ' was.
-                                    zee = stwr(line_f)("words").ToString
+                                    s_word = stwr(line_f)("words").ToString
                                 End If
                             Else
-                                zee = ""
+                                s_word = ""
                             End If
-                            If zee.Trim <> "" Then
+                            If s_word.Trim <> "" Then
 
                                 If (a_word <> " ") Then
                                 End If
                                 '-------check punctuation----------
-                                If Not upper_lower(a_word, zee) Then
-                                    If (a_word <> " " And zee <> " ") Then
-                                        a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString = "" And one("line_number") = ar("line_number") And one("stu_line_number").ToString = sr("line_number").ToString And one("words") = zee And one("ex_num") = p).ToArray
+                                If Not upper_lower(a_word, s_word) Then
+                                    If (a_word <> " " And s_word <> " ") Then
+                                        a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString = "" And one("line_number") = ar("line_number") And one("stu_line_number").ToString = sr("line_number").ToString And one("words") = s_word And one("ex_num") = p).ToArray
                                         If a_wordsnew.Count = 0 Then
                                             awr(i)("a_line") = "-"
-                                            Console.WriteLine("行號：3465" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：-")
+                                            Console.WriteLine("行號：3465" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & s_word & "  標記：-")
                                         Else
                                             ' The student's word appears among the unmarked answer
                                             ' words. If that answer word is more than one place
@@ -265,7 +265,7 @@ Partial Public Class score_new
                                             ' one substitution and is marked on both sides.
                                             If a_wordsnew(0)("words_number") - stwr(line_f)("words_number") > 1 Then
                                                 awr(i)("a_line") = "-"
-                                                Console.WriteLine("行號：3469" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：-")
+                                                Console.WriteLine("行號：3469" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & s_word & "  標記：-")
                                             Else
                                                 awr(i)("b_line") = "*"
                                                 awr(i)("word_compare") = 102
@@ -273,7 +273,7 @@ Partial Public Class score_new
                                                 stwr(line_f)("b_line") = "*"
                                                 stwr(line_f)("word_compare") = 102
                                                 awr(i)("word_compare_s") = stwr(line_f)("words_number")
-                                                Console.WriteLine("行號：3474" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：*")
+                                                Console.WriteLine("行號：3474" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & s_word & "  標記：*")
                                                 ' This clears any '-' on the answer word at the
                                                 ' student word's position, so the substitution is
                                                 ' not counted twice.
@@ -281,7 +281,7 @@ Partial Public Class score_new
                                                 If awnew.Length > 0 Then
                                                     If Not awnew(0)("a_line").ToString = "" Then
                                                         awnew(0)("a_line") = ""
-                                                        Console.WriteLine("行號：3481" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  消除：-")
+                                                        Console.WriteLine("行號：3481" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & s_word & "  消除：-")
                                                     End If
 
                                                 End If
@@ -303,18 +303,18 @@ Partial Public Class score_new
                             End If
                         End If
                         '-----------------------控制考生位置----------------------
-                        If Not upper_lower1(a_word, zee) Then
+                        If Not upper_lower1(a_word, s_word) Then
 
                             If a_word = "  " Then
                                 If line_f < stwr.Length - 1 Then
                                     a_wordsnew = (From one In dtAnswerWords Where one("a_line").ToString <> "" And one("line_number") = ar("line_number") And one("stu_line_number").ToString = sr("line_number").ToString And one("words") <> "" And one("ex_num") = p).ToArray
                                     If a_wordsnew.Count = 0 Then
                                         awr(i)("a_line") = "-"
-                                        Console.WriteLine("行號：3520" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：-")
+                                        Console.WriteLine("行號：3520" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & s_word & "  標記：-")
                                     Else
                                         a_wordsnew(0)("word_compare") = awr(i)("words_number")
                                         a_wordsnew(0)("b_line") = ""
-                                        Console.WriteLine("行號：3524" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  消除：*")
+                                        Console.WriteLine("行號：3524" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & s_word & "  消除：*")
                                     End If
                                 End If
                             Else
@@ -324,26 +324,26 @@ Partial Public Class score_new
                                     ' marked. An empty student word never marks it either.
                                     If awr(i)("words").ToString.IndexOf(stwr(line_f)("words").ToString) = -1 Then
                                         awr(i)("a_line") = "-"
-                                        Console.WriteLine("行號：3539" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：-")
+                                        Console.WriteLine("行號：3539" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & s_word & "  標記：-")
                                     End If
                                 Else
                                     awr(i)("a_line") = "-"
-                                    Console.WriteLine("行號：3543" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & zee & "  標記：-")
+                                    Console.WriteLine("行號：3543" & "  題目單字：" & a_word & "  題目單字index：" & i & "   考生輸入單字：" & s_word & "  標記：-")
                                 End If
 
-                                If zee <> " " And line_f > stwr.Length Then
+                                If s_word <> " " And line_f > stwr.Length Then
                                     stwr(line_f)("word_compare") = 102
                                 End If
                                 If (line_f <= stwr.Length - 1) Then
                                     If (a_word <> "     ") Then
-                                        If (zee <> "" And zee <> " ") Then
+                                        If (s_word <> "" And s_word <> " ") Then
                                            stwr(line_f)("b_line") = "*"
                                         End If
                                     End If
                                 End If
                             End If
                         Else    'student have blank word same answer
-                            If zee <> "" Then '   word=""空白亦有再過一次
+                            If s_word <> "" Then '   word=""空白亦有再過一次
                                 stwr(line_f)("word_compare") = awr(i)("words_number").ToString
                                 stwr(line_f)("b_line") = ""
                                 awr(i)("word_compare") = stwr(line_f)("words_number")
@@ -363,7 +363,7 @@ Partial Public Class score_new
                 End If
                 ' The cursor moves on only when a student word was taken. A blank or missing
                 ' student word leaves line_f in place for the next answer word.
-                If zee <> "" Then line_f = line_f + 1
+                If s_word <> "" Then line_f = line_f + 1
             Next
         End If
         check_student_word_compare0(p, sr("line_number").ToString)

@@ -22,8 +22,8 @@ Partial Public Class score_new
 
         Dim SN As Double
         For i = 0 To dv.Count - 1
-            Dim bline As String = "A  "
-            Dim aline As String = "B  "
+            Dim aline As String = "A  "
+            Dim bline As String = "B  "
             Dim cline As String = ""
 
             '第一筆
@@ -41,13 +41,13 @@ Partial Public Class score_new
                             ' Each word takes a column as wide as the word, so the marker lines
                             ' stay aligned under the text. A marker fills the first column and the
                             ' rest is padded.
-                            bline &= StrDup(drAnswerWords(iword).Item("words").ToString.Length, " ")
+                            aline &= StrDup(drAnswerWords(iword).Item("words").ToString.Length, " ")
                         Else
-                            bline &= drAnswerWords(iword).Item("a_line").ToString & StrDup(drAnswerWords(iword).Item("words").ToString.Length - 1, " ")
+                            aline &= drAnswerWords(iword).Item("a_line").ToString & StrDup(drAnswerWords(iword).Item("words").ToString.Length - 1, " ")
                             error_count_word += 1
                         End If
                     Next
-                    sw.WriteLine(bline)
+                    sw.WriteLine(aline)
                     sw.WriteLine("B")
                     sw.WriteLine(dv.Item(i).Item("line_number"))
                     all_error += error_count_word
@@ -89,18 +89,18 @@ Partial Public Class score_new
             If drAnswerWord1.Length > 0 Then
                 For iword As Integer = 0 To drAnswerWord1.Length - 1
                     If (drAnswerWord1(iword).Item("a_line").ToString = "") Then
-                        bline &= StrDup(drAnswerWord1(iword).Item("words").ToString.Length, " ")
+                        aline &= StrDup(drAnswerWord1(iword).Item("words").ToString.Length, " ")
                     Else
-                        bline &= drAnswerWord1(iword).Item("a_line").ToString & StrDup(drAnswerWord1(iword).Item("words").ToString.Length - 1, " ")
+                        aline &= drAnswerWord1(iword).Item("a_line").ToString & StrDup(drAnswerWord1(iword).Item("words").ToString.Length - 1, " ")
                     End If
                 Next
             Else
                 Dim drAnswerWord2() As DataRow = dtAnswerWords.Select("line_number=" & dv.Item(i).Item("line_number").ToString & " and ex_num=" & p)
                 For iword As Integer = 0 To drAnswerWord2.Length - 1
                     If (drAnswerWord2(iword).Item("a_line").ToString = "") Then
-                        bline &= StrDup(drAnswerWord2(iword).Item("words").ToString.Length, " ")
+                        aline &= StrDup(drAnswerWord2(iword).Item("words").ToString.Length, " ")
                     Else
-                        bline &= drAnswerWord2(iword).Item("a_line").ToString & StrDup(drAnswerWord2(iword).Item("words").ToString.Length - 1, " ")
+                        aline &= drAnswerWord2(iword).Item("a_line").ToString & StrDup(drAnswerWord2(iword).Item("words").ToString.Length - 1, " ")
                     End If
                 Next
             End If
@@ -109,7 +109,7 @@ Partial Public Class score_new
             ' Lineerror below.
             all_error += Convert.ToInt32(dv.Item(i).Item("line_word_errors").ToString) + Convert.ToInt32(dv.Item(i).Item("line_errors").ToString)
             Dim drStudent2() As DataRow = dtStudent.Select("line_compare=" & dv.Item(i).Item("line_number") & " and ex_num=" & p)
-            sw.WriteLine(bline)
+            sw.WriteLine(aline)
             Dim ResultString As String = ""
             ' A line_compare of zero or less means no student line, so only the "B  " prefix is
             ' written.
@@ -129,20 +129,20 @@ Partial Public Class score_new
                     For iword As Integer = 0 To dvWords.Count - 1
                         cline &= dvWords.Item(iword).Item("words").ToString
                         If dvWords.Item(iword).Item("b_line").ToString = "" Then
-                            aline &= StrDup(dvWords.Item(iword).Item("words").ToString.Length, " ")
+                            bline &= StrDup(dvWords.Item(iword).Item("words").ToString.Length, " ")
                         Else
                             ' For an empty word, Length - 1 would pass -1 to StrDup, which raises
                             ' ArgumentException. This branch keeps the count at zero.
                             If (dvWords.Item(iword).Item("words").ToString.Length > 0) Then
-                                aline &= dvWords.Item(iword).Item("b_line").ToString & StrDup(dvWords.Item(iword).Item("words").ToString.Length - 1, " ")
+                                bline &= dvWords.Item(iword).Item("b_line").ToString & StrDup(dvWords.Item(iword).Item("words").ToString.Length - 1, " ")
                             Else
-                                aline &= dvWords.Item(iword).Item("b_line").ToString & StrDup(dvWords.Item(iword).Item("words").ToString.Length, " ")
+                                bline &= dvWords.Item(iword).Item("b_line").ToString & StrDup(dvWords.Item(iword).Item("words").ToString.Length, " ")
                             End If
 
                         End If
                     Next
 
-                    sw.WriteLine(aline)
+                    sw.WriteLine(bline)
                     sw.WriteLine(cline)
                     If dv.Item(i).Item("is_last_line").ToString = "1" Then
                         If Not dv.Item(i).Item("line_number").ToString = dv.Item(i).Item("is_last_line").ToString Then
@@ -179,7 +179,7 @@ Partial Public Class score_new
                     dvWords.Sort = "line_number asc"
                 End If
             Else
-                sw.WriteLine(aline)
+                sw.WriteLine(bline)
             End If
             ResultString += "   Lineerror:" & Convert.ToInt32(dv.Item(i).Item("line_word_errors").ToString) + Convert.ToInt32(dv.Item(i).Item("line_errors").ToString) & "   Allerror:" & all_error & "   " & dv.Item(i).Item("line_extra_data")
             Console.WriteLine(ResultString)
@@ -200,16 +200,16 @@ Partial Public Class score_new
                     sw.WriteLine(dv.Item(i).Item("line_number").ToString + " " + dv.Item(i).Item("line_words").ToString)
                 End If
 
-                bline = "A  " : aline = "B  " : cline = ""
+                aline = "A  " : bline = "B  " : cline = ""
                 Dim drAnswerWord As DataRow() = dtAnswerWords.Select("stu_line_number=" & drAnswer2(i1).Item("line_compare").ToString & " and line_number=" & dv.Item(i).Item("line_number").ToString & " and ex_num=" & p)
                 For i2 As Integer = 0 To drAnswerWord.Length - 1
                     If (drAnswerWord(i2).Item("a_line").ToString = "") Then
-                        bline &= StrDup(drAnswerWord(i2).Item("words").ToString.Length, " ")
+                        aline &= StrDup(drAnswerWord(i2).Item("words").ToString.Length, " ")
                     Else
-                        bline &= drAnswerWord(i2).Item("a_line").ToString & StrDup(drAnswerWord(i2).Item("words").ToString.Length - 1, " ")
+                        aline &= drAnswerWord(i2).Item("a_line").ToString & StrDup(drAnswerWord(i2).Item("words").ToString.Length - 1, " ")
                     End If
                 Next
-                sw.WriteLine(bline)
+                sw.WriteLine(aline)
 
                 If Convert.ToInt32(drAnswer2(i1).Item("line_compare").ToString) > 0 Then
                     Dim drStudent As DataRow() = dtStudent.Select("ex_num=" + p.ToString + " and line_number=" & Convert.ToInt32((drAnswer2(i1).Item("line_compare").ToString)))
@@ -225,17 +225,17 @@ Partial Public Class score_new
                         For iword As Integer = 0 To dvWords.Count - 1
                             cline &= dvWords.Item(iword).Item("words").ToString
                             If dvWords.Item(iword).Item("b_line").ToString = "" Then
-                                aline &= StrDup(dvWords.Item(iword).Item("words").ToString.Length, " ")
+                                bline &= StrDup(dvWords.Item(iword).Item("words").ToString.Length, " ")
                             Else
-                                aline &= dvWords.Item(iword).Item("b_line").ToString & StrDup(Math.Max(dvWords.Item(iword).Item("words").ToString.Length - 1, 0), " ")
+                                bline &= dvWords.Item(iword).Item("b_line").ToString & StrDup(Math.Max(dvWords.Item(iword).Item("words").ToString.Length - 1, 0), " ")
                             End If
                         Next
 
-                        sw.WriteLine(aline)
+                        sw.WriteLine(bline)
                         sw.WriteLine(cline)
                     End If
                 Else
-                    sw.WriteLine(aline)
+                    sw.WriteLine(bline)
                     sw.WriteLine()
                 End If
                 all_error += Convert.ToInt32(drAnswer2(i1).Item("line_word_errors").ToString) + Convert.ToInt32(drAnswer2(i1).Item("line_errors").ToString)
@@ -284,12 +284,12 @@ Partial Public Class score_new
         ' Mode 5 writes to ANS.mdb through its own connection. The blocks below check for other
         ' modes, so leaving oleCmd1 on this connection does not reach them.
         If ExamArgs.WindowMode = "5" Then
-            Dim strAnsConnect As Common.DbConnectionStringBuilder = DbConBuilder.AccessDbConBuilder.GetBuilderWithPassword("Microsoft.ACE.OLEDB.12.0", "<ANS_DB_PASSWORD>", ExamArgs.SaveExamFilePath + "ANS.mdb")
-            Dim SourceConnStr As New OleDb.OleDbConnection(strAnsConnect.ConnectionString)
-            oleCmd1.Connection = SourceConnStr
+            Dim dbBuilder As Common.DbConnectionStringBuilder = DbConBuilder.AccessDbConBuilder.GetBuilderWithPassword("Microsoft.ACE.OLEDB.12.0", "<ANS_DB_PASSWORD>", ExamArgs.SaveExamFilePath + "ANS.mdb")
+            Dim ans_connection As New OleDb.OleDbConnection(dbBuilder.ConnectionString)
+            oleCmd1.Connection = ans_connection
             '處理T3資料庫
             Try
-                SourceConnStr.Open()
+                ans_connection.Open()
                 ' On the first attempt, delete then insert, so a retake replaces the earlier row.
                 If ExamArgs.TestNo = "1" Then '刪除當前KeyIn資料
                     oleCmd1.CommandText = "Delete * from KeyIn where ExamPlaceNo=? and ExamNo=? and UserID=? AND ExamPaperNo=?"
@@ -328,7 +328,7 @@ Partial Public Class score_new
             Catch ex As Exception
                 MessageBox.Show("T3測驗資料庫錯誤！" & ex.ToString)
             Finally
-                If SourceConnStr.State = ConnectionState.Open Then SourceConnStr.Close()
+                If ans_connection.State = ConnectionState.Open Then ans_connection.Close()
             End Try
         End If
         Try

@@ -499,12 +499,12 @@ Partial Public Class score_new
         Dim drAnswer As DataRow
         Dim works_compare As String
 
-        Dim correct As Integer
+        Dim stu_pos As Integer
 
         Dim ir As DataRow
         Dim swt As String
 
-        Dim correct_c As Integer
+        Dim word_errors As Integer
 
         Dim str1 As String
         Dim a As Integer
@@ -528,34 +528,34 @@ Partial Public Class score_new
                 ir("stu_line_number") = drStudent("line_number")
                 ir("ex_num") = p
                 ir("line_words") = line_words
-                correct_c = 0
+                word_errors = 0
                 swt = "line_number=" & drStudent("line_number") & " and ex_num=" & p
                 Dim dr() As DataRow = dtStudentWords.Select(swt)
-                correct = 0
-                ' correct is the position in the student line being paired with the current answer
+                stu_pos = 0
+                ' stu_pos is the position in the student line being paired with the current answer
                 ' word.
                 For i As Integer = 0 To drAW.Length - 1
                     str1 = drAW(i)("words").ToString
                     str2 = ""
                     ' Once the student words run out, the remaining answer words count neither as
                     ' errors nor as correct.
-                    If correct > dr.Length - 1 Then
+                    If stu_pos > dr.Length - 1 Then
                         Exit For
                     Else
-                        str2 = dr(correct)("words").ToString
+                        str2 = dr(stu_pos)("words").ToString
                     End If
 
                     If str1 <> str2 Then
-                        a = get_student_word(dr, str1, correct)
+                        a = get_student_word(dr, str1, stu_pos)
                         If a <> -1 Then
                             ' A match found further along is accepted only within four places.
                             ' From position 3, a match at 7 moves the position there, while one at
                             ' 8 is ignored and word 3 is compared as it is.
-                            If Math.Abs(a - correct) < 5 Then
-                                correct = a
+                            If Math.Abs(a - stu_pos) < 5 Then
+                                stu_pos = a
                                 str2 = dr(a)("words").ToString
                             Else
-                                str2 = dr(correct)("words").ToString
+                                str2 = dr(stu_pos)("words").ToString
                             End If
                         Else
                             ' When get_student_word returns -1, the answer word is treated as
@@ -567,10 +567,10 @@ Partial Public Class score_new
                     ' Answer words that are exactly one, two or five spaces are not scored.
                     If str1 <> " " And str1 <> "     " And str1 <> "  " Then
                         If upper_lower(str1, str2) = False Then
-                            correct_c = correct_c + 1
+                            word_errors = word_errors + 1
                             ' word_errors holds the running count, so after the loop it equals
                             ' this pair's total errors.
-                            ir("word_errors") = correct_c
+                            ir("word_errors") = word_errors
                         Else
                             ir("word_corrects") += 1
                         End If
@@ -578,7 +578,7 @@ Partial Public Class score_new
                     ' The position advances only when a student word was paired. After a missing
                     ' answer word, the next answer word is compared against the same student word.
                     If str2 <> "" Then
-                        correct = correct + 1
+                        stu_pos = stu_pos + 1
                     End If
 
                 Next

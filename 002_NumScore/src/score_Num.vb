@@ -340,12 +340,12 @@ Public Class score_Num
         If ExamArgs.WindowMode = "5" Then
             Dim dbBuilder = AccessDbConBuilder.GetBuilderWithPassword("Microsoft.ACE.OLEDB.12.0", "YOUR_ANS_DB_PASSWORD", ExamArgs.SaveExamFilePath & "ANS.mdb")
 
-            Dim db_connection_re = New System.Data.OleDb.OleDbConnection(dbBuilder.ConnectionString)
+            Dim ans_connection = New System.Data.OleDb.OleDbConnection(dbBuilder.ConnectionString)
             ' comm stays bound to this connection afterwards. The mode 3, 4 and 1/2 blocks below
             ' never run when the mode is 5.
-            comm.Connection = db_connection_re
+            comm.Connection = ans_connection
             Try
-                db_connection_re.Open()
+                ans_connection.Open()
                 If ExamArgs.TestNo = "1" Then
                     ' Test 1 replaces any earlier row for the same place, exam, user and paper, so
                     ' a retake overwrites the stored score.
@@ -376,8 +376,8 @@ Public Class score_Num
             Catch ex As Exception
                 MessageBox.Show("T3測驗資料庫錯誤！" & ex.ToString)
             Finally
-                If db_connection_re.State = ConnectionState.Open Then
-                    db_connection_re.Close()
+                If ans_connection.State = ConnectionState.Open Then
+                    ans_connection.Close()
                 End If
             End Try
         End If
