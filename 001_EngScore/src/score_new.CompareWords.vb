@@ -7,7 +7,6 @@ Partial Public Class score_new
     Public Function check_last_word(ByVal position As Integer, ByVal line_number As Integer, ByVal p As Integer)
         Dim sql As String
         Dim correct_line_exist() As DataRow
-        Dim b As Integer = p
         Dim line_compare As Integer
         Dim word_compare As Integer = 0
         Dim sp As Integer = 0
@@ -18,30 +17,30 @@ Partial Public Class score_new
         find_b_line = False
         '' find last word number
         ' A line of blank words has no last word to check.
-        If dtStudentWords.Compute("Max(words_number)", "line_number=" & line_number & " and ex_num=" & b & " and words <>' '") Is DBNull.Value Then
+        If dtStudentWords.Compute("Max(words_number)", "line_number=" & line_number & " and ex_num=" & p & " and words <>' '") Is DBNull.Value Then
             Return find_b_line
         End If
-        find_word_max_order = dtStudentWords.Compute("Max(words_number)", "line_number=" & line_number & " and ex_num=" & b & " and words <>' '")
+        find_word_max_order = dtStudentWords.Compute("Max(words_number)", "line_number=" & line_number & " and ex_num=" & p & " and words <>' '")
 
         ' Throws IndexOutOfRangeException when the exercise has no student row with this line
         ' number.
-        line_compare = dtStudent.Select("ex_num=" & b & " and line_number=" & line_number)(0)("line_compare")
+        line_compare = dtStudent.Select("ex_num=" & p & " and line_number=" & line_number)(0)("line_compare")
 
         a_word_compare = 0
         ' Max over no rows gives DBNull, so a_word_compare stays 0 when the answer line has no
         ' words.
-        If Not dtAnswerWords.Compute("Max(words_number)", "line_number=" & line_compare & " and ex_num=" & b).ToString = "" Then
-            a_word_compare = dtAnswerWords.Compute("Max(words_number)", "line_number=" & line_compare & " and ex_num=" & b).ToString
+        If Not dtAnswerWords.Compute("Max(words_number)", "line_number=" & line_compare & " and ex_num=" & p).ToString = "" Then
+            a_word_compare = dtAnswerWords.Compute("Max(words_number)", "line_number=" & line_compare & " and ex_num=" & p).ToString
         End If
-        correct_line_exist = dtAnswer.Select("line_number=" & line_compare & " and ex_num=" & b)
+        correct_line_exist = dtAnswer.Select("line_number=" & line_compare & " and ex_num=" & p)
         word_compare = 0
         sp = 0
 
         ' word_compare becomes the highest non-blank answer word already matched (word_compare>0).
         ' It stays 0 when nothing on the line was matched.
-        If Not dtAnswerWords.Compute("Max(words_number)", "words <> ' ' and word_compare>0 and line_number=" & line_compare & " and ex_num=" & b) Is DBNull.Value Then
-            word_compare = dtAnswerWords.Compute("Max(words_number)", "words <> ' ' and word_compare>0 and line_number=" & line_compare & " and ex_num=" & b).ToString
-            sql = "word_compare=" & word_compare & " and line_number=" & line_number & " and ex_num=" & b
+        If Not dtAnswerWords.Compute("Max(words_number)", "words <> ' ' and word_compare>0 and line_number=" & line_compare & " and ex_num=" & p) Is DBNull.Value Then
+            word_compare = dtAnswerWords.Compute("Max(words_number)", "words <> ' ' and word_compare>0 and line_number=" & line_compare & " and ex_num=" & p).ToString
+            sql = "word_compare=" & word_compare & " and line_number=" & line_number & " and ex_num=" & p
             Dim a_b() As DataRow = dtAnswerWords.Select(sql)
             If a_b.Length = 0 Then
                 sp = 0
@@ -59,20 +58,20 @@ Partial Public Class score_new
 
         End If
 
-        Dim find_mistake As Integer = dtAnswerWords.Compute("Count(words_number)", "words <> ' ' and word_compare=0 and line_number=" & line_compare & " and ex_num=" & b & " and words_number>" & word_compare).ToString
+        Dim find_mistake As Integer = dtAnswerWords.Compute("Count(words_number)", "words <> ' ' and word_compare=0 and line_number=" & line_compare & " and ex_num=" & p & " and words_number>" & word_compare).ToString
 
-        sql = "line_number =" & line_compare & " and ex_num=" & b & " and words_number>=" & word_compare & " and words<>' '"
+        sql = "line_number =" & line_compare & " and ex_num=" & p & " and words_number>=" & word_compare & " and words<>' '"
         Dim find_word_exist() As DataRow = dtAnswerWords.Select(sql)
         If find_word_exist.Length > 0 Then
             ' find_word_max_order is the number of the student's last non-blank word.
-            Dim last_word() As DataRow = dtStudentWords.Select("line_number=" & line_number & " and ex_num=" & b & " and words_number=" & find_word_max_order)
+            Dim last_word() As DataRow = dtStudentWords.Select("line_number=" & line_number & " and ex_num=" & p & " and words_number=" & find_word_max_order)
             Dim st_last_word As String = last_word(0)("words")
 
             Dim start_num As Integer = 0
             Dim st_ As String = String.Empty
             ' The query is deferred, so each Count and each index runs it again over
             ' dtAnswerWords.
-            Dim get_right_word = (From r In dtAnswerWords Where r.Field(Of String)("ex_num") = b.ToString And r.Field(Of Integer)("line_number") = line_compare And r.Field(Of String)("words").StartsWith(st_last_word) Select r)
+            Dim get_right_word = (From r In dtAnswerWords Where r.Field(Of String)("ex_num") = p.ToString And r.Field(Of Integer)("line_number") = line_compare And r.Field(Of String)("words").StartsWith(st_last_word) Select r)
             If get_right_word.Count > 0 Then
                 ' Every candidate already starts with st_last_word, so the first one decides. It
                 ' wins if its number equals the student's last word number or is less than three
@@ -96,21 +95,21 @@ Partial Public Class score_new
             End If
 
             ' Throws when no answer word on the line has words_number equal to word_compare.
-            start_num = Convert.ToInt32(dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & b & " and words_number=" & word_compare)(0)("words_number"))
+            start_num = Convert.ToInt32(dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & word_compare)(0)("words_number"))
             If st_ = String.Empty Then
-                If dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & b & " and words_number=" & start_num).Length > 0 Then
-                    st_ = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & b & " and words_number=" & start_num)(0)("words")
+                If dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & start_num).Length > 0 Then
+                    st_ = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & start_num)(0)("words")
                 End If
 
             End If
-            Dim max_num As Integer = Convert.ToInt32(dtAnswerWords.Compute("Max(words_number)", "line_number =" & line_compare & " and ex_num=" & b))
+            Dim max_num As Integer = Convert.ToInt32(dtAnswerWords.Compute("Max(words_number)", "line_number =" & line_compare & " and ex_num=" & p))
             If st_.StartsWith(st_last_word) Then
                 For i As Integer = start_num To max_num Step 1
                     ' Any failure, including a gap in words_number where Select finds no row, is
                     ' swallowed and that number is skipped.
                     Try
 
-                        Dim r As String = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & i)(0)("words")
+                        Dim r As String = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & i)(0)("words")
                         ' Words of one, two or five spaces count as blank. Only non-blank words
                         ' lower line_word_errors, and never below 0.
                         If Not r = " " And Not r = "     " And Not r = "  " Then
@@ -118,11 +117,11 @@ Partial Public Class score_new
                                 correct_line_exist(0)("line_word_errors") = correct_line_exist(0)("line_word_errors") - 1
                             End If
 
-                            dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & i)(0)("a_line") = ""
+                            dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & i)(0)("a_line") = ""
                         Else
 
-                            If dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & i)(0)("words") = "  " Then
-                                dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & i)(0)("a_line") = ""
+                            If dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & i)(0)("words") = "  " Then
+                                dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & i)(0)("a_line") = ""
                             End If
                         End If
                     Catch ex As Exception
@@ -139,15 +138,15 @@ Partial Public Class score_new
                 End If
                 ' line_word_errors is rebuilt from the marks still set on answer and student
                 ' words. This replaces the decrements made in the loop above.
-                Dim word_fixed() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & line_compare & " and stu_line_number=" & line_number & " and ex_num=" & b)
-                Dim word_fixed_by_stu() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & b)
+                Dim word_fixed() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & line_compare & " and stu_line_number=" & line_number & " and ex_num=" & p)
+                Dim word_fixed_by_stu() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & p)
 
                 correct_line_exist(0)("line_word_errors") = word_fixed_by_stu.Length() + word_fixed.Length
                 correct_line_exist(0)("line_errors") = 0
             Else
                 Dim last_line() As DataRow = dtStudent.Select("is_last_line=1")
 
-                Dim a_line() As DataRow = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b)
+                Dim a_line() As DataRow = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p)
 
                 If a_line(a_line.Length - 1)("words").ToString.Length < st_last_word.Length Then
                     last_line(0)("line_strikes") = last_line(0)("line_strikes") - st_last_word.Length + a_line(a_line.Length - 1)("words").ToString.Length + 1
@@ -156,14 +155,14 @@ Partial Public Class score_new
                 ' This branch applies only when exactly two answer words follow the last matched
                 ' one.
                 If word_compare + 2 = max_num Then
-                    st_ = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & b & " and words_number=" & word_compare + 2)(0)("words")
+                    st_ = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & word_compare + 2)(0)("words")
                     If st_.StartsWith(st_last_word) Then
-                        Dim tp() As DataRow = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & word_compare + 2)
+                        Dim tp() As DataRow = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & word_compare + 2)
                         If tp.Length <> 0 Then
                             tp(0)("a_line") = ""
                         End If
 
-                        Dim tp_body() As DataRow = dtStudentWords.Select("line_number=" & line_number & " and ex_num=" & b & " and words_number=" & find_word_max_order)
+                        Dim tp_body() As DataRow = dtStudentWords.Select("line_number=" & line_number & " and ex_num=" & p & " and words_number=" & find_word_max_order)
                         If tp_body.Length > 0 Then
                             tp_body(0)("b_line") = ""
                             correct_line_exist(0)("line_word_errors") = correct_line_exist(0)("line_word_errors") - 1
@@ -175,7 +174,7 @@ Partial Public Class score_new
                     If word_compare > 1 Then
                         ' If the answer word just before the last match equals the student's last
                         ' word, start one earlier so it is cleared too.
-                        If dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & b & " and words_number=" & word_compare - 1)(0)("words") = st_last_word Then
+                        If dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & word_compare - 1)(0)("words") = st_last_word Then
                             start_num = start_num - 1
                         End If
                     End If
@@ -183,11 +182,11 @@ Partial Public Class score_new
 
                     For i As Integer = start_num To max_num Step 1
                         Try
-                            If dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & i)(0)("words") <> " " Then
-                                dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & i)(0)("a_line") = ""
+                            If dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & i)(0)("words") <> " " Then
+                                dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & i)(0)("a_line") = ""
                             Else
-                                If dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & i)(0)("words") = "  " Then
-                                    dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & b & " and words_number=" & i)(0)("a_line") = ""
+                                If dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & i)(0)("words") = "  " Then
+                                    dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & i)(0)("a_line") = ""
 
                                 End If
                             End If
@@ -195,8 +194,8 @@ Partial Public Class score_new
 
                         End Try
                     Next
-                    Dim word_fixed() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & line_compare & " and stu_line_number=" & line_number & " and ex_num=" & b)
-                    Dim word_fixed_by_stu() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & b)
+                    Dim word_fixed() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & line_compare & " and stu_line_number=" & line_number & " and ex_num=" & p)
+                    Dim word_fixed_by_stu() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & p)
                     correct_line_exist(0)("line_word_errors") = word_fixed_by_stu.Length + word_fixed.Length
                     correct_line_exist(0)("line_errors") = 0
                 End If

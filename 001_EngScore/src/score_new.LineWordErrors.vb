@@ -92,8 +92,7 @@ Partial Public Class score_new
         End If
     End Sub
     Function get_student_lastword() As Integer
-        Dim lw As Integer = 0
-        Return lw
+        Return 0
     End Function
     ''' <summary>
     ''' This checks the indentation of a line whose answer starts with five spaces. If the student

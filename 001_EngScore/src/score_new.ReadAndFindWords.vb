@@ -627,7 +627,7 @@ Partial Public Class score_new
             If i <= a_word.Length - 1 And i <= s_word.Length - 1 Then
                 t1 = a_word(i)
                 t2 = s_word(i)
-                If Convert.ToInt32(t1) <> Convert.ToInt32(t2) Then
+                If t1 <> t2 Then
                     fd = False
                     Exit For
                 End If
@@ -654,7 +654,7 @@ Partial Public Class score_new
             If i <= a_word.Trim.Length - 1 And i <= s_word.Trim.Length - 1 Then
                 t1 = a_word(i)
                 t2 = s_word(i)
-                If Convert.ToInt32(t1) <> Convert.ToInt32(t2) Then
+                If t1 <> t2 Then
                     fd = False
                     Exit For
                 End If

@@ -162,8 +162,8 @@ Partial Public Class score_new
                         Else
                             ' The cap is the trimmed model length plus one. For example, "The cat"
                             ' gives 8, so 10 typed strokes count as 8.
-                            If Convert.ToInt32(drStudent(0).Item("line_strikes").ToString) > Convert.ToInt32(dv.Item(i).Item("line_words").ToString.Trim.Length + 1) Then
-                                countAllStroke += Convert.ToInt32(dv.Item(i).Item("line_words").ToString.Trim.Length + 1)
+                            If Convert.ToInt32(drStudent(0).Item("line_strikes").ToString) > dv.Item(i).Item("line_words").ToString.Trim.Length + 1 Then
+                                countAllStroke += dv.Item(i).Item("line_words").ToString.Trim.Length + 1
                                 ResultString = "Linestroke:" & dv.Item(i).Item("line_words").ToString.Trim.Length + 1 & "    Allstroke:" & countAllStroke
                             Else
                                 countAllStroke += Convert.ToInt32(drStudent(0).Item("line_strikes").ToString)
@@ -173,7 +173,7 @@ Partial Public Class score_new
                     Else
                         ' Lines that are not the last line are credited with the full model length
                         ' plus one, whatever the student typed.
-                        countAllStroke += Convert.ToInt32(dv.Item(i).Item("line_words").ToString.Trim.Length + 1)
+                        countAllStroke += dv.Item(i).Item("line_words").ToString.Trim.Length + 1
                         ResultString = "Linestroke:" & dv.Item(i).Item("line_words").ToString.Trim.Length + 1 & "    Allstroke:" & countAllStroke
                     End If
                     dvWords.Sort = "line_number asc"
@@ -262,10 +262,10 @@ Partial Public Class score_new
         End If
         If p = 1 Then
             ' Math.Ceiling rounds any fraction up, so 22.1 is stored as 23.
-            Score1 = Math.Ceiling(exam_score).ToString
+            Score1 = Math.Ceiling(exam_score)
             Err1 = 0
         ElseIf p = 2 Then
-            Score2 = Math.Ceiling(exam_score).ToString
+            Score2 = Math.Ceiling(exam_score)
             Err2 = 0
         End If
 

@@ -138,12 +138,12 @@ Public Class score_Num
         Else
             For xx As Integer = 1 To 2
                 Dim answer_data As String = get_answer(ExamArgs.ExamPaperFilePath & ExamArgs.ExamPaperNo & ".lib", xx)
-                Dim student_file_name As String = ExamArgs.SaveExamFilePath & "NTest-" & CType(xx, String)
+                Dim student_file_name As String = ExamArgs.SaveExamFilePath & "NTest-" & xx
                 If IO.File.Exists(student_file_name) Then
                     Dim student_data As String = get_Student(student_file_name)
                     write_to_table(answer_data, xx)
                     compare_word()
-                    write_log("NTest-" & CType(xx, String), xx)
+                    write_log("NTest-" & xx, xx)
                 End If
             Next
         End If
@@ -235,11 +235,11 @@ Public Class score_Num
         End If
         ' Uses the exact seconds, unlike strikes_per_minute: 580 net strikes in 150 s gives
         ' ceiling(580 / 150 * 60) = 232.
-        Dim net_score As Integer = CInt(Math.Ceiling(Convert.ToDouble(net_strikes) / Convert.ToDouble(ex_time) * 60))
+        Dim net_score As Integer = CInt(Math.Ceiling(net_strikes / ex_time * 60))
 
         ' Divides by whole minutes only, so leftover seconds are dropped: 600 strikes in 150 s
         ' gives 600 / 2 = 300, not 240. A test under one minute divides by its exact seconds.
-        Dim strikes_per_minute As Integer = CInt(Math.Ceiling(CInt(total_strikes) / If(CDbl(str_time) = 0, ex_time / 60, CDbl(str_time))))
+        Dim strikes_per_minute As Integer = CInt(Math.Ceiling(total_strikes / If(CDbl(str_time) = 0, ex_time / 60, CDbl(str_time))))
 
         ' The rate is errors against strikes per minute, not against total strikes, and is rounded
         ' to a whole number. For example, 4 / 300 * 100 = 1.33 gives "1". No strikes give "0".
@@ -548,8 +548,7 @@ Public Class score_Num
         Dim str_line() As String = answer_data.Trim.Split(vbCr)
         Dim idxEx As Integer = 0
         For i As Integer = 0 To str_line.Length - 1
-            Dim ln_temp As String = str_line(i).Replace(vbLf, "")
-            Dim str_ln() As String = ln_temp.Split("|")
+            Dim str_ln() As String = str_line(i).Replace(vbLf, "").Split("|")
             Dim idxWord As Integer = 0
             For idxWord = 0 To str_ln.Length - 1
                 If idxWord = 0 Then
