@@ -68,7 +68,7 @@ Partial Public Class score_new
             Dim st_last_word As String = last_word(0)("words")
 
             Dim start_num As Integer = 0
-            Dim st_ As String = String.Empty
+            Dim a_last_word As String = String.Empty
             ' The query is deferred, so each Count and each index runs it again over
             ' dtAnswerWords.
             Dim get_right_word = (From r In dtAnswerWords Where r.Field(Of String)("ex_num") = p.ToString And r.Field(Of Integer)("line_number") = line_compare And r.Field(Of String)("words").StartsWith(st_last_word) Select r)
@@ -81,14 +81,14 @@ Partial Public Class score_new
                 For i As Integer = 0 To get_right_word.Count - 1
                     If get_right_word(i)("words").ToString.StartsWith(st_last_word) Then
                         If get_right_word(i)("words_number") = find_word_max_order Then
-                            st_ = get_right_word(i)("words")
+                            a_last_word = get_right_word(i)("words")
                             Exit For
                         End If
                         If get_right_word(i)("words_number") - find_word_max_order < 3 Or get_right_word(i)("words_number") - find_word_max_order < -3 Then
-                            st_ = get_right_word(i)("words")
+                            a_last_word = get_right_word(i)("words")
                             Exit For
                         End If
-                        st_ = get_right_word(get_right_word.Count - 1)("words")
+                        a_last_word = get_right_word(get_right_word.Count - 1)("words")
                         Exit For
                     End If
                 Next
@@ -96,14 +96,14 @@ Partial Public Class score_new
 
             ' Throws when no answer word on the line has words_number equal to word_compare.
             start_num = Convert.ToInt32(dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & word_compare)(0)("words_number"))
-            If st_ = String.Empty Then
+            If a_last_word = String.Empty Then
                 If dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & start_num).Length > 0 Then
-                    st_ = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & start_num)(0)("words")
+                    a_last_word = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & start_num)(0)("words")
                 End If
 
             End If
             Dim max_num As Integer = Convert.ToInt32(dtAnswerWords.Compute("Max(words_number)", "line_number =" & line_compare & " and ex_num=" & p))
-            If st_.StartsWith(st_last_word) Then
+            If a_last_word.StartsWith(st_last_word) Then
                 For i As Integer = start_num To max_num Step 1
                     ' Any failure, including a gap in words_number where Select finds no row, is
                     ' swallowed and that number is skipped.
@@ -131,7 +131,7 @@ Partial Public Class score_new
                 ' Adds the full length of the student's last word, including any padding.
                 correct_line_exist(0)("get_strikes") = correct_line_exist(0)("get_strikes") + last_word(0)("words").ToString.Length
                 ' An empty b_line means the last word was accepted. "*" leaves it marked as wrong.
-                If st_.IndexOf(st_last_word.Trim) <> -1 Then
+                If a_last_word.IndexOf(st_last_word.Trim) <> -1 Then
                     last_word(0)("b_line") = ""
                 Else
                     last_word(0)("b_line") = "*"
@@ -155,8 +155,8 @@ Partial Public Class score_new
                 ' This branch applies only when exactly two answer words follow the last matched
                 ' one.
                 If word_compare + 2 = max_num Then
-                    st_ = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & word_compare + 2)(0)("words")
-                    If st_.StartsWith(st_last_word) Then
+                    a_last_word = dtAnswerWords.Select("line_number =" & line_compare & " and ex_num=" & p & " and words_number=" & word_compare + 2)(0)("words")
+                    If a_last_word.StartsWith(st_last_word) Then
                         Dim tp() As DataRow = dtAnswerWords.Select("line_number=" & line_compare & " and ex_num=" & p & " and words_number=" & word_compare + 2)
                         If tp.Length <> 0 Then
                             tp(0)("a_line") = ""

@@ -31,7 +31,7 @@ Partial Public Class score_new
     ''' an error. Falling short of 61 is only an error when the student line is not the last line.
     ''' </summary>
     Sub check_line_error(ByVal sr As DataRow, ByVal ar As DataRow)
-        Dim awr() As DataRow
+        Dim stwr() As DataRow
 
         Dim line_word As String = ""
         Dim length As Integer
@@ -74,19 +74,19 @@ Partial Public Class score_new
         End If
         ' The student line must have at least one word row for this to yield a number.
         si = dtStudentWords.Compute("max(words_number)", "line_number=" & sr("line_number") & " and ex_num=" & sr("ex_num"))
-        awr = dtStudentWords.Select("words_number=" & si & " and line_number=" & sr("line_number") & " and ex_num=" & sr("ex_num"))
-        If awr.Length > 0 Then
-            If awr(0)("words").ToString.EndsWith(" ") And awr(0)("words").ToString.StartsWith(" ") Then
-                space_new = awr(0)("words").ToString.Length - awr(0)("words").ToString.Trim.Length
+        stwr = dtStudentWords.Select("words_number=" & si & " and line_number=" & sr("line_number") & " and ex_num=" & sr("ex_num"))
+        If stwr.Length > 0 Then
+            If stwr(0)("words").ToString.EndsWith(" ") And stwr(0)("words").ToString.StartsWith(" ") Then
+                space_new = stwr(0)("words").ToString.Length - stwr(0)("words").ToString.Trim.Length
                 ' This checks the trailing blank run. Because Trim empties an all-blank word, the
                 ' difference is the whole length. "   " gives 3, which is 2 or more, so it is one
                 ' error.
-                If awr(0)("words").ToString.Length - awr(0)("words").ToString.Trim.Length >= 2 Then
+                If stwr(0)("words").ToString.Length - stwr(0)("words").ToString.Trim.Length >= 2 Then
                     ar("line_errors") += 1
                 End If
-                If check_blank(awr(0)("words")) Then
+                If check_blank(stwr(0)("words")) Then
                     ' This keeps one space as a strike. A word "   " loses 2.
-                    ar("get_strikes") -= (awr(0)("words").ToString.Length - 1)
+                    ar("get_strikes") -= (stwr(0)("words").ToString.Length - 1)
                 End If
             End If
         End If
@@ -101,7 +101,7 @@ Partial Public Class score_new
     ''' </summary>
     Public Sub check_first_line(ByVal sr As DataRow, ByVal ar As DataRow)
         Dim line_word As String
-        Dim ar_word As String = ""
+        Dim first_word As String = ""
         Dim swr() As DataRow
         Dim i As Integer
         Dim si As Integer
@@ -132,15 +132,15 @@ Partial Public Class score_new
                 End If
             Else
                 swr = dtStudentWords.Select("ex_num=" & sr("ex_num") & " and line_number=" & sr("line_number"))
-                ar_word = ""
+                first_word = ""
                 For i = 0 To swr.Length - 1
                     If swr(i)("words").ToString.Trim <> "" Then
-                        ar_word = swr(i)("words").ToString
+                        first_word = swr(i)("words").ToString
                         Exit For
                     End If
                 Next
-                ' With no word rows, ar_word stays "" and IndexOf returns 0, so no error is added.
-                si = sr("line_words").ToString.IndexOf(ar_word)
+                ' With no word rows, first_word stays "" and IndexOf returns 0, so no error is added.
+                si = sr("line_words").ToString.IndexOf(first_word)
                 If si > 5 Then
                     ar("line_errors") += 1
                 End If
@@ -159,7 +159,7 @@ Partial Public Class score_new
         Dim i As Integer
         Dim a_word As String
         Dim a_wordsnew As DataRow()
-        Dim ar_wordsnew As DataRow()
+        Dim s_wordsnew As DataRow()
         Dim awnew() As DataRow
         Dim sc As Integer
         Dim result As String
@@ -369,11 +369,11 @@ Partial Public Class score_new
         check_student_two(p, sr("line_number").ToString)
         check_compare_not1(ar, awr, stwr)
         a_wordsnew = dtAnswerWords.Select("a_line<>'' and line_number =" & ar("line_number") & " and stu_line_number=" & sr("line_number") & " and ex_num=" & p)
-        ar_wordsnew = dtStudentWords.Select("b_line<>'' and line_number=" & sr("line_number") & " and ex_num=" & p)
+        s_wordsnew = dtStudentWords.Select("b_line<>'' and line_number=" & sr("line_number") & " and ex_num=" & p)
         ' The error count is the number of '-' answer words plus the number of '*' student words.
         ' Two missing words and one extra word give 3. The three passes above must run first so
         ' the marks are final before counting.
-        ar("line_word_errors") = ar_wordsnew.Length + a_wordsnew.Length
+        ar("line_word_errors") = s_wordsnew.Length + a_wordsnew.Length
         If ar("is_last_line").ToString = "1" Then
             result = "ex_num=" & p & " and line_number=" & sr("line_number") & " and words=' '"
             ' This adds one strike for every single-space word but the first. Four blanks add 3,

@@ -253,9 +253,9 @@ Partial Public Class score_new
         ' seconds. For example, 1200 strokes, 10 errors, TestRates 5, para2 5 and ex_time 600 give
         ' 1150 / 5 / 600 * 60 = 23.
         Dim exam_score As Double = (countAllStroke - (all_error * ExamArgs.TestRates)) / para2 / ex_time * 60
-        Dim ierr_score1 As Integer = countAllStroke - (all_error * ExamArgs.TestRates)
+        Dim right_chr As Integer = countAllStroke - (all_error * ExamArgs.TestRates)
         SN = (all_error / countAllStroke) * 100
-        ' Only exam_score is clamped at zero; ierr_score1 can stay negative and is stored as
+        ' Only exam_score is clamped at zero; right_chr can stay negative and is stored as
         ' RightChr in practice mode.
         If exam_score < 0 Then
             exam_score = 0
@@ -391,7 +391,7 @@ Partial Public Class score_new
                 End If
 
                 ' Int truncates to whole minutes, so 90 seconds gives 1 minute and the 30 left over.
-                oleCmd1.CommandText = "Insert into TempScore(ID,StuName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average,TestDate) Values (?,?,?,?,?,'ENG','" & Int(ExamArgs.UseExamTime / 60) & "分" & ExamArgs.UseExamTime Mod 60 & "秒'," & countAllStroke & "," & ierr_score1 & "," & all_error & "," & Err3 & "," & Score3 & ",'" & DateTime.Now.ToString() & "')"
+                oleCmd1.CommandText = "Insert into TempScore(ID,StuName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average,TestDate) Values (?,?,?,?,?,'ENG','" & Int(ExamArgs.UseExamTime / 60) & "分" & ExamArgs.UseExamTime Mod 60 & "秒'," & countAllStroke & "," & right_chr & "," & all_error & "," & Err3 & "," & Score3 & ",'" & DateTime.Now.ToString() & "')"
                 SetCommandParameters(oleCmd1, ExamArgs.UserID, ExamArgs.UserName, ExamArgs.SeatNo, modestr, ExamArgs.ExamPaperNo & "-" & ExamArgs.TestNo)
                 oleCmd1.ExecuteNonQuery()
             End If

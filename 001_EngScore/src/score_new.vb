@@ -497,7 +497,7 @@ Partial Public Class score_new
     Sub compare_line_words(ByVal p As Integer)
         Dim line_words As Integer
         Dim drAnswer As DataRow
-        Dim works_compare As String
+        Dim words_filter As String
 
         Dim stu_pos As Integer
 
@@ -511,8 +511,8 @@ Partial Public Class score_new
         Dim str2 As String
 
         For Each drAnswer In dtAnswer.Select("ex_num=" & p)
-            works_compare = "line_number=" & drAnswer("line_number") & " and ex_num=" & p
-            Dim drAW() As DataRow = dtAnswerWords.Select(works_compare)
+            words_filter = "line_number=" & drAnswer("line_number") & " and ex_num=" & p
+            Dim drAW() As DataRow = dtAnswerWords.Select(words_filter)
             line_words = 0
             For j As Integer = 0 To drAW.Length - 1
                 ' line_words counts only words that are not blank after trimming, while the loop

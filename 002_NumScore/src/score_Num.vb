@@ -525,15 +525,15 @@ Public Class score_Num
         Dim rReturn As String = ""
         Dim sr As System.IO.StreamReader
         sr = New IO.StreamReader(answer_file)
-        Dim str11 As String = sr.ReadToEnd
+        Dim answer_string As String = sr.ReadToEnd
         sr.Close()
         Dim c As New Crypt
-        str11 = c.Decrypt(str11)
+        answer_string = c.Decrypt(answer_string)
         Dim spliter(0) As String
         spliter(0) = ".pa" & vbCrLf
         ' The decrypted key must hold at least two sections separated by ".pa" and CRLF. Test 1
         ' reads section 0 then 1, and test 2 reads section 1 then 0.
-        Dim str() As String = str11.Split(spliter, StringSplitOptions.None)
+        Dim str() As String = answer_string.Split(spliter, StringSplitOptions.None)
         If iType = 1 Then
             rReturn = rReturn & str(0) & str(1)
         ElseIf iType = 2 Then
