@@ -4,7 +4,7 @@ Imports ProjUtility
 Partial Public Class score_new
 
 
-#Region "-------------------- #---------------------"
+#Region "Line length and indent checks"
 
 
     ''' <summary>
